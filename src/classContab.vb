@@ -3,7 +3,7 @@ Imports System.Windows.Forms.MessageBoxIcon
 Imports System.Windows.Forms.DialogResult
 Imports System.Windows.Forms
 
-Friend Class classContab
+Public Class classContab
 
     Public Sub New()
 

@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.IO
 Imports Modulos.classPrincipal
 
-Friend Class classFTP
+Public Class classFTP
 
     ''' <summary>
     ''' Returns True once the server answers the upload. Any failure shows a message box and returns

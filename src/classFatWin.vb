@@ -35,7 +35,7 @@ Public Class classFatWin
         ' A message that already starts with "[" is taken as stamped. Any other message gets
         ' "[dd/MM/yyyy HH:mm]: " from the database clock.
         If Left(astrMensagem, 1) <> "[" Then
-            astrMensagem = "[" & Format(GetDataHoraMySQL, "dd/MM/yyyy HH:mm") & "]: " & astrMensagem
+            astrMensagem = "[" & Format(BuscaDataHoraAtual, "dd/MM/yyyy HH:mm") & "]: " & astrMensagem
         End If
 
         ' Without uc_faturamento the history lives in a per-group table named unid plus the

@@ -30,8 +30,8 @@ Public Class classMySQL
     Private Shared ReadOnly dbCommandOracle As New ADODB.Command
 
     'DBF 
-    Public Shared icnxDbf As New System.Data.OleDb.OleDbConnection
-    Public Shared icmdDbf As New System.Data.OleDb.OleDbCommand
+    Public Shared icnxDbf As System.Data.OleDb.OleDbConnection
+    Public Shared icmdDbf As System.Data.OleDb.OleDbCommand
     Public Shared mySqlDataBaseEsquema As String = "information_schema"
     Public Shared mySqlDataBaseColunas As String = "columns"
     Public Shared mySqlDataBaseTabelas As String = "tables"
@@ -184,7 +184,7 @@ Sair:
     ''' </summary>
     Public Shared Function Tenta_Reconectar() As Boolean
         If (pint_Contador_Tentativa_Conexao) < 3 Then
-            If (dbCommand.State) = 1 Then
+            If (dbConnection.State) = 1 Then
                 dbConnection.Close()
             End If
             If Not Conectar(classPrincipal.mySqlHostName, classPrincipal.mySqlPort, classPrincipal.mySqlDataBase, classPrincipal.mySqlUserName, classPrincipal.mySqlPassWord) Then
@@ -248,16 +248,14 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
     ''' <param name="ordemColunas">Objeto List(Of string) que contém a ordem das colunas sem os espaços</param>
     Public Shared Sub FillDataGrid_Os_Ordem(ByVal strSql As String, ByRef dgv As DataGridView, ByRef ordemColunas As List(Of String))
         Dim Recordset As New Recordset
-        Dim dtAdp As OleDb.OleDbDataAdapter
         Dim ds As DataSet
         Dim dt As DataTable
-        Dim sbQuery As Text.StringBuilder
+        Dim sbQuery As System.Text.StringBuilder
 
         Try
-            dtAdp = New OleDb.OleDbDataAdapter
             ds = New DataSet("Pesquisa")
             dt = New DataTable
-            sbQuery = New Text.StringBuilder
+            sbQuery = New System.Text.StringBuilder
 
 
             'preenche a coleção Recordset com os registros da consulta SQL
@@ -273,7 +271,8 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
                         dgv.Columns.Clear()
 
                         'preeche o objeto DataAdapter com o conteúdo do Recordset
-                        dtAdp.Fill(ds, Recordset, "Tabela")
+                        ds.Tables.Add(classPrincipal.Convert_Record_Set_To_DataTable(Recordset))
+                        ds.Tables(0).TableName = "Tabela"
 
                         'adiciona o dataadapter na datgridview
                         dgv.DataSource = ds
@@ -320,7 +319,9 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
                         'limpa todas as colunas da datagridview
                         dgv.Columns.Clear()
                         'preeche o objeto DataAdapter com o conteúdo do rsnew
-                        dtAdp.Fill(ds, rsNew, "Tabela")
+                        rsNew.MoveFirst()
+                        ds.Tables.Add(classPrincipal.Convert_Record_Set_To_DataTable(rsNew))
+                        ds.Tables(0).TableName = "Tabela"
                         'adiciona o dataadapter na datgridview
                         dgv.DataSource = ds
                         dgv.DataMember = "Tabela"
@@ -366,12 +367,12 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
     Public Shared Sub FillDataGrid(ByVal astrSql As String, ByRef adtgDados As DataGridView)
         Dim rs As New ADODB.Recordset
         Try
-            Dim da As New OleDbDataAdapter
             Dim ds As New DataSet("Pesquisa")
 
             If Consultar(astrSql, rs) = True Then
                 adtgDados.Columns.Clear()
-                da.Fill(ds, rs, "Tabela")
+                ds.Tables.Add(classPrincipal.Convert_Record_Set_To_DataTable(rs))
+                ds.Tables(0).TableName = "Tabela"
                 adtgDados.DataSource = ds
                 adtgDados.DataMember = "Tabela"
             End If
@@ -386,12 +387,12 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
     Public Shared Sub FillDataGridNovo(ByVal astrSql As String, ByRef adtgDados As DataGridView, ByRef imgList As ImageList)
         Dim rs As New ADODB.Recordset
         Try
-            Dim da As New OleDbDataAdapter
             Dim ds As New DataSet("Pesquisa")
 
             If Consultar(astrSql, rs) = True Then
                 adtgDados.Columns.Clear()
-                da.Fill(ds, rs, "Tabela")
+                ds.Tables.Add(classPrincipal.Convert_Record_Set_To_DataTable(rs))
+                ds.Tables(0).TableName = "Tabela"
                 ds.Tables("Tabela").Columns.Add("Situacao", GetType(Bitmap)).SetOrdinal(0)
                 For Each dr As Data.DataRow In ds.Tables("Tabela").Rows
                     ' IIf evaluates both branches, so the ImageList needs at least two images even
@@ -815,9 +816,10 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
     ''' no desenvolvimento, caso necessário usar outros ambientes, como SqlServer, Oracle e etc.
     ''' </summary>
     Public Shared Sub ConectarDbf()
-
-
-
+        ' Like ExecutarDBF there is no Try: failures reach the caller.
+        icnxDbf = New System.Data.OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Application.StartupPath & ";Extended Properties=dBASE IV;")
+        icmdDbf = New System.Data.OleDb.OleDbCommand
+        icnxDbf.Open()
     End Sub
 
 

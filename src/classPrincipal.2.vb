@@ -94,10 +94,10 @@ Partial Public Class classPrincipal
         'Então monte um dia em um mês.
         Dim ultimoDIa As Date = DateSerial(Year(intData), _
                                            Month(intData), _
-                                           Day(intData) - 1)
+                                           DateAndTime.Day(intData) - 1)
 
         'Retorn apenas o dia do último dia do mês
-        Return Day(ultimoDIa)
+        Return DateAndTime.Day(ultimoDIa)
 
     End Function
 
@@ -163,7 +163,7 @@ Partial Public Class classPrincipal
         If classMySQL.Consultar(pSql, rst, pExibirMsgErro, True) Then
             If rst.State = ADODB.ObjectStateEnum.adStateOpen Then
                 If rst.RecordCount > 0 Then
-                    Return IIf(IsDBNull(rst.Fields("`qtde`").Value), 0, rst.Fields(0).Value)
+                    Return IIf(IsDBNull(rst.Fields("qtde").Value), 0, rst.Fields(0).Value)
                 Else
                     Return 0
                 End If

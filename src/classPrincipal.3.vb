@@ -265,7 +265,7 @@ Partial Public Class classPrincipal
                 ' Each placeholder is replaced only when its argument is given. Otherwise the
                 ' token stays in the text.
                 If nrdocto <> "" Then strHistorico = Replace(strHistorico, "[NRDOCTO]", nrdocto)
-                If Not IsDBNull(data) Then strHistorico = Replace(strHistorico, "[DATA]", Format(data, "dd/MM/yyyy"))
+                If Trim(data) <> "" Then strHistorico = Replace(strHistorico, "[DATA]", Format(CDate(data), "dd/MM/yyyy"))
                 ' "Standard" gives two decimals with grouping in the current culture: 1234.5
                 ' becomes "1.234,50" under pt-BR.
                 If valor <> 0 Then strHistorico = Replace(strHistorico, "[VALOR]", Format(valor, "Standard"))

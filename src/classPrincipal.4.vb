@@ -501,7 +501,7 @@ Partial Public Class classPrincipal
         iSql = iSql & "`protocolo` = " & lstrProtocolo & ", "
         iSql = iSql & "`sub_protocolo` = " & lintIdSub & ", "
         iSql = iSql & "`codigo_classificacao_comercial` = '" & SetStringMySql(pCodigoClassificaoComercial, True) & "', "
-        iSql = iSql & "`data_hora` = '" & Format(GetDataHoraMySQL(), "yyyy-MM-dd HH:mm:ss") & "' , "
+        iSql = iSql & "`data_hora` = '" & Format(BuscaDataHoraAtual(), "yyyy-MM-dd HH:mm:ss") & "' , "
         iSql = iSql & "`evento` = '" & SetStringMySql(pEvento, True) & "', "
         ' Ids are written as given, so 0 is stored as 0 here, not NULL.
         iSql = iSql & "`id_consumidor` = " & pIdConsumidor & ", "

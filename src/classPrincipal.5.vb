@@ -240,7 +240,7 @@ Partial Public Class classPrincipal
             BuscarDataAtual = str_data
         Else
             ' Any other type shows a message and returns an empty string.
-            MsgBox("Parâmetro de data inválido ", MsgBoxStyle.Critical, pstrMsgForm)
+            MsgBox("Parâmetro de data inválido ", MsgBoxStyle.Critical, pstrSistema)
             Return ""
         End If
 

@@ -176,7 +176,7 @@ Partial Public Class classPrincipal
         ' first of next month gives the last day, for example 29 for February 2024.
         dtePeriodo = DateSerial(strano, strMes + 1, 1)
 
-        strDia = Day(DateSerial(Year(dtePeriodo), Month(dtePeriodo), Day(dtePeriodo) - 1))
+        strDia = DateAndTime.Day(DateSerial(Year(dtePeriodo), Month(dtePeriodo), DateAndTime.Day(dtePeriodo) - 1))
         Return DateSerial(strano, strMes, strDia)
 
     End Function
@@ -490,7 +490,7 @@ Partial Public Class classPrincipal
 
         ' Credentials are sent only when the setting is exactly "S".
         If GetConfig("email.autenticacao", Nothing, "", "") = "S" Then
-            smtp.Credentials = New System.Net.NetworkCredential(GetConfig("email.Usuario", Nothing, "", ""), GetConfig("email.Senha", Nothing, "", ""))
+            smtp.Credentials = New System.Net.NetworkCredential(CStr(GetConfig("email.Usuario", Nothing, "", "")), CStr(GetConfig("email.Senha", Nothing, "", "")))
         End If
 
         mail.Attachments.Clear()
@@ -624,6 +624,43 @@ Partial Public Class classPrincipal
         Finally
             rs_rs = Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Readies a text for a MySQL single-quoted literal. With pRetirar False, backslashes and single
+    ''' quotes are doubled. With True they are dropped, so the text is already safe in a literal and
+    ''' escaping it again leaves it unchanged. Nothing gives "".
+    ''' </summary>
+    Public Shared Function SetStringMySql(ByVal texto As String, ByVal pRetirar As Boolean) As String
+        If texto Is Nothing Then Return ""
+        If pRetirar Then Return texto.Replace("\", "").Replace("'", "")
+        Return EscaparSQL(texto)
+    End Function
+
+    ''' <summary>
+    ''' A number written for SQL with a dot as decimal separator in any culture: 2,5 gives "2.5".
+    ''' </summary>
+    Public Shared Function SetDoubleMySql(ByVal valor As Object) As String
+        Return CDbl(valor).ToString(Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' Only the digits of the text: "(48) 9888-7777" gives "4898887777". Nothing gives "".
+    ''' </summary>
+    Public Shared Function GetNumericFromString(ByVal texto As String) As String
+        If texto Is Nothing Then Return ""
+        Return System.Text.RegularExpressions.Regex.Replace(texto, "[^0-9]", "")
+    End Function
+
+    ''' <summary>
+    ''' The text without any of the given characters: ("123.456-7", ".-") gives "1234567".
+    ''' </summary>
+    Public Shared Function RetirarCaracter(ByVal texto As String, ByVal caracteres As String) As String
+        If texto Is Nothing Then Return ""
+        For Each caracter As Char In If(caracteres, "")
+            texto = texto.Replace(caracter, "")
+        Next
+        Return texto
     End Function
 
 

@@ -63,12 +63,12 @@ Partial Public Class classPrincipal
     Public Shared strBD_Vida As String = ""
     Public Shared strBD_Fornecedor As String = ""
     Public Shared strBD_PlanoContas As String = ""
-    Public Shared strBD_Dda_Nss As String = ""
-    Public Shared strBD_Mcpse_Nss As String = ""
-    Public Shared strBD_Cep_Nss As String = ""
-    Public Shared strBD_Cbo_Nss As String = ""
-    Public Shared strBD_Cnae_Nss As String = ""
-    Public Shared strBD_Audit_Nss As String = ""
+    Public Shared strBD_Dda_Selteza As String = ""
+    Public Shared strBD_Mcpse_Selteza As String = ""
+    Public Shared strBD_Cep_Selteza As String = ""
+    Public Shared strBD_Cbo_Selteza As String = ""
+    Public Shared strBD_Cnae_Selteza As String = ""
+    Public Shared strBD_Audit_Selteza As String = ""
 
     Public Shared strBD_Bdgd As String = ""
     Public Shared strBD_Faturamento As String = ""
@@ -91,10 +91,6 @@ Partial Public Class classPrincipal
 
     Public Shared istrOracleHome As String = ""
     Public Shared istrTNSNAMESORACaminho As String = ""
-
-    Private Shared Function EscaparSql(ByVal texto As String) As String
-        Return Replace(Replace(texto, "\", "\\"), "'", "''")
-    End Function
 
 #Region "Configurações de Sistema"
     Public Shared Function GetConfig(ByVal Parameter As String, Optional Return_Default As Object = Nothing, Optional Schema_Name As String = "", Optional Table_Name_Config As String = "") As Object
