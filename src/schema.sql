@@ -68,11 +68,11 @@ CREATE TABLE IF NOT EXISTS `tarifa_classe` (
 
 CREATE TABLE IF NOT EXISTS `classe` (
   `id` INT NOT NULL PRIMARY KEY,
-  `descricao` VARCHAR(100),
+  `descricao` VARCHAR(100) COMMENT 'Descrição da classe',
   `ativo` TINYINT(1) NOT NULL DEFAULT 1,
   `id_tarifa_classe` INT,
   FOREIGN KEY (`id_tarifa_classe`) REFERENCES `tarifa_classe` (`id`)
-);
+) COMMENT 'Classes de consumo';
 
 CREATE TABLE IF NOT EXISTS `natureza` (
   `id` INT NOT NULL PRIMARY KEY,
@@ -147,7 +147,7 @@ CREATE TABLE IF NOT EXISTS `classificacao_comercial` (
 CREATE TABLE IF NOT EXISTS `consumidor` (
   `id` INT NOT NULL PRIMARY KEY,
   `nome` VARCHAR(150),
-  `cpf_cnpj` VARCHAR(20),
+  `cpf_cnpj` VARCHAR(20) UNIQUE,
   `matricula` INT,
   `email` VARCHAR(100),
   `telefone` VARCHAR(20),
@@ -166,7 +166,7 @@ CREATE TABLE IF NOT EXISTS `uc` (
   `tipo_fase` CHAR(1),
   `zlc` VARCHAR(11),
   FOREIGN KEY (`id_consumidor`) REFERENCES `consumidor` (`id`)
-);
+) COMMENT 'Unidades consumidoras';
 
 CREATE TABLE IF NOT EXISTS `os` (
   `id` VARCHAR(20) NOT NULL,

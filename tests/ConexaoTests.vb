@@ -1,13 +1,58 @@
+Imports Microsoft.Win32
+
+''' <summary>Jobs 1 to 4, 6, 7 and 10: connections, queries, statements, transactions.</summary>
 Public Class ConexaoTests
+
     <Fact>
     Public Sub Conectar_usa_o_driver_instalado()
         Conecta()
         Assert.Equal("Driver={MySQL ODBC 5.3 Unicode Driver}", classMySQL.connectionStringDriver)
         Assert.Equal(1, classMySQL.GetEstadoConexao())
+        Assert.True(classMySQL.Desconectar())
+        Assert.Equal(0, classMySQL.GetEstadoConexao())
+        Assert.False(classMySQL.Desconectar())
+        Conecta()
+        Assert.Equal(1, classMySQL.GetEstadoConexao())
+    End Sub
+
+    <Fact>
+    Public Sub Sem_driver_registrado_nao_conecta()
+        Dim chave As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\ODBC\ODBCINST.INI\ODBC Drivers", True)
+        Dim nomes As String() = {"MySQL ODBC 5.3 Unicode Driver", "MySQL ODBC 3.51 Driver"}
+        Dim driver As String = classMySQL.connectionStringDriver
+        Try
+            For Each n In nomes
+                chave.DeleteValue(n)
+            Next
+            Assert.False(classPrincipal.RegKeyExists("HKEY_LOCAL_MACHINE\SOFTWARE\ODBC\ODBCINST.INI\ODBC Drivers\MySQL ODBC 5.3 Unicode Driver"))
+            Assert.Equal("", classPrincipal.GetMySqlDriver())
+            classMySQL.connectionStringDriver = ""
+            classMySQL.Desconectar()
+            Assert.False(classMySQL.Conectar(Host, 3306, Base, Usuario, Senha))
+        Finally
+            For Each n In nomes
+                chave.SetValue(n, "Installed")
+            Next
+            classMySQL.connectionStringDriver = driver
+        End Try
+        Assert.Equal("Driver={MySQL ODBC 5.3 Unicode Driver}", classPrincipal.GetMySqlDriver())
+        Conecta()
+    End Sub
+
+    <Fact>
+    Public Sub Consultar_devolve_os_tipos_das_colunas()
+        Conecta()
         Dim rs As New ADODB.Recordset
-        Assert.True(classMySQL.Consultar("SELECT 'ção' AS texto, 1.5 AS valor", rs))
-        Assert.Equal("ção", rs.Fields("TEXTO").Value)
-        Assert.Equal(1.5D, rs.Fields("valor").Value)
+        Assert.True(classMySQL.Consultar("SELECT NULL AS nulo, 'Ação é útil' AS texto, CAST(1234.5 AS DECIMAL(10,2)) AS valor, DATE '2024-01-05' AS dia, X'0102FF' AS dados", rs))
+        Assert.Equal(1, rs.RecordCount)
+        Assert.IsType(Of DBNull)(rs.Fields("NULO").Value)
+        Assert.Equal("Ação é útil", rs.Fields(1).Value)
+        Assert.IsType(Of Decimal)(rs.Fields("valor").Value)
+        Assert.Equal(1234.5D, CDec(rs.Fields("valor").Value))
+        Assert.Equal(New Date(2024, 1, 5), CDate(rs.Fields("dia").Value))
+        Assert.Equal(New Byte() {1, 2, 255}, DirectCast(rs.Fields("dados").Value, Byte()))
+        Assert.Throws(Of Runtime.InteropServices.COMException)(Function() rs.Fields("nao_ha"))
+        Assert.Equal("Table 'x' doesn't exist", classMySQL.FormatErrorMessage("[ma-3.1.15][10.11]Table 'x' doesn't exist"))
     End Sub
 
     <Fact>
@@ -19,5 +64,91 @@ Public Class ConexaoTests
         Assert.False(ok)
         Assert.Equal(1146, classMySQL.dbConnection.Errors(0).NativeError)
         Assert.Contains("nao_existe' doesn't exist", Assert.Single(textos))
+        ' Without the message nothing is shown.
+        Assert.Empty(Mensagens(Sub() ok = classMySQL.Consultar("SELECT * FROM `nao_existe`", rs, False, False)))
+    End Sub
+
+    <Fact>
+    Public Sub Consultar_reconecta_depois_de_perder_a_conexao()
+        Conecta()
+        Dim rs As New ADODB.Recordset
+        Assert.True(classMySQL.Consultar("SELECT CONNECTION_ID() AS id", rs))
+        Dim sessao = rs.Fields("id").Value
+        Sql("KILL CONNECTION " & sessao)
+        rs = New ADODB.Recordset
+        Assert.True(classMySQL.Consultar("SELECT CONNECTION_ID() AS id", rs))
+        Assert.NotEqual(sessao, rs.Fields("id").Value)
+        Assert.Equal(0, classMySQL.pint_Contador_Tentativa_Conexao)
+    End Sub
+
+    <Fact>
+    Public Sub Executar_conta_os_registros_e_registra_o_erro()
+        Conecta()
+        Sql("DELETE FROM regional WHERE id BETWEEN 9901 AND 9903")
+        Sql("INSERT INTO regional (id, descricao) VALUES (9901, ?), (9902, ?)", "A", "B")
+        Dim afetados As Integer
+        Assert.True(classMySQL.Executar("DELETE FROM regional WHERE id BETWEEN 9901 AND 9903", False, False, afetados))
+        Assert.Equal(2, afetados)
+
+        Dim ok As Boolean = True
+        Dim textos = Mensagens(Sub() ok = classMySQL.Executar("INSERT INTO nao_existe SET x = 1"))
+        Assert.False(ok)
+        Assert.Contains("doesn't exist", Assert.Single(textos))
+        Assert.Equal("INSERT INTO nao_existe SET x = 1", Valor("SELECT `sql` FROM erro ORDER BY id DESC LIMIT 1"))
+    End Sub
+
+    <Fact>
+    Public Sub Transacao_confirma_e_desfaz()
+        Conecta()
+        Sql("DELETE FROM regional WHERE id IN (9904, 9905)")
+        Assert.True(classMySQL.StartTransaction())
+        classMySQL.Executar("INSERT INTO regional SET id = 9904, descricao = 'desfeita'")
+        Assert.True(classMySQL.Rollback())
+        Assert.True(classMySQL.StartTransaction())
+        classMySQL.Executar("INSERT INTO regional SET id = 9905, descricao = 'confirmada'")
+        Assert.Equal(0, CInt(Valor("SELECT COUNT(*) FROM regional WHERE id = 9905")))
+        Assert.True(classMySQL.Commit())
+        Assert.Equal(0, CInt(Valor("SELECT COUNT(*) FROM regional WHERE id = 9904")))
+        Assert.Equal(1, CInt(Valor("SELECT COUNT(*) FROM regional WHERE id = 9905")))
+    End Sub
+
+    <Fact>
+    Public Sub Event_scheduler_liga_e_desliga()
+        Conecta()
+        classMySQL.Set_Status_Event_Scheduler("ON")
+        Assert.True(classMySQL.Get_Status_Event_Scheduler())
+        classMySQL.Set_Status_Event_Scheduler("OFF")
+        Assert.False(classMySQL.Get_Status_Event_Scheduler())
+    End Sub
+
+    <Fact>
+    Public Sub Conexoes_de_atualizacao_e_do_faturamento()
+        Conecta()
+        Assert.True(classMySQL.ConectarBancoUpdate(Host, 3306, Base, Usuario, Senha))
+        Assert.Equal(1, classMySQL.dbConnectionUpdate.State)
+        classMySQL.dbConnectionUpdate.Close()
+
+        Assert.True(classMySQL.ConectarFatwin(Host, 3306, "fatwin", Usuario, Senha))
+        Assert.True(classMySQL.ExecutarFatwin("REPLACE INTO configuracoes SET nome = 'teste.fatwin', valor = 'Ação'"))
+        Dim rs As New ADODB.Recordset
+        Assert.True(classMySQL.ConsultarFatwin("SELECT valor FROM configuracoes WHERE nome = 'teste.fatwin'", rs))
+        Assert.Equal("Ação", rs.Fields("valor").Value)
+        Assert.True(classMySQL.DesconectarFatwin())
+        Assert.False(classMySQL.DesconectarFatwin())
+    End Sub
+
+    <Fact>
+    Public Sub ConectarDbf_chega_ao_OleDb_que_o_Mono_nao_tem()
+        ' The finalizer of an OleDb object ends a Mono process, so the call runs in a process of its own.
+        Dim pasta As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim info As New ProcessStartInfo("csharp", "-r:""" & Path.Combine(pasta, "ADODB.dll") & """ -r:""" & Path.Combine(pasta, "Modulos.dll") & """ -e ""Modulos.classMySQL.ConectarDbf();""") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p As Process = Process.Start(info)
+            Dim saida As String = p.StandardOutput.ReadToEnd() & p.StandardError.ReadToEnd()
+            p.WaitForExit()
+            Assert.Contains("OleDb is not implemented", saida)
+            Assert.Contains("System.Data.OleDb.OleDbConnection..ctor", saida)
+            Assert.Contains("Modulos.classMySQL.ConectarDbf", saida)
+        End Using
     End Sub
 End Class
