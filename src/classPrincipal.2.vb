@@ -163,7 +163,7 @@ Partial Public Class classPrincipal
         If classMySQL.Consultar(pSql, rst, pExibirMsgErro, True) Then
             If rst.State = ADODB.ObjectStateEnum.adStateOpen Then
                 If rst.RecordCount > 0 Then
-                    Return IIf(IsDBNull(rst.Fields("qtde").Value), 0, rst.Fields(0).Value)
+                    Return IIf(IsDBNull(rst.Fields("qtde").Value), 0, rst.Fields("qtde").Value)
                 Else
                     Return 0
                 End If
