@@ -108,7 +108,7 @@ Partial Public Class classPrincipal
                     strSql += "`prazo` = " & Replace(GetValorCampoTabela("`prazo_grupo_a`", "`classificacao_comercial`", "`id` = '" & codClassSql & "'", "0", True, ""), ",", ".") & ", "
                 End If
             Else
-                strSql += "`prazo` = " & pPrazo & ", "
+                strSql += "`prazo` = " & SetDoubleMySql(pPrazo) & ", "
             End If
         End If
         ' Like the description, the unit and the customer name are copied into the order when it
@@ -151,7 +151,7 @@ Partial Public Class classPrincipal
         strSql += "`solicitante` = '" & SetStringMySql(solicitante, False) & "', "
         strSql += "`historico` = '" & SetStringMySql(historico, False) & "', "
         strSql += "`tipo_fase` = '" & SetStringMySql(tipo_fase, False) & "', "
-        strSql += "`kw` = " & kw & ", "
+        strSql += "`kw` = " & SetDoubleMySql(kw) & ", "
         strSql += "`id_motivo` = " & id_motivo & ", "
         strSql += "`descricao_motivo` = '" & SetStringMySql(descricao_motivo, False) & "', "
         strSql += "`status` = 'Incluída', "
