@@ -116,9 +116,9 @@ Public Class ConsultaTests
     Public Sub VerificaValorUniqueKey_com_e_sem_a_propria_chave()
         Sql("DELETE FROM uc WHERE id_consumidor = 9978")
         Sql("DELETE FROM consumidor WHERE id = 9978")
-        Sql("INSERT INTO consumidor (id, nome, cpf_cnpj) VALUES (9978, ?, ?)", "Ana", "111.444.777-35")
-        Assert.True(classPrincipal.VerificaValorUniqueKey("consumidor", "cpf_cnpj", "111.444.777-35"))
-        Assert.False(classPrincipal.VerificaValorUniqueKey("consumidor", "cpf_cnpj", "111.444.777-35", " AND id <> 9978"))
+        Sql("INSERT INTO consumidor (id, nome, cpf_cnpj) VALUES (9978, ?, ?)", "Ana", "390.533.447-05")
+        Assert.True(classPrincipal.VerificaValorUniqueKey("consumidor", "cpf_cnpj", "390.533.447-05"))
+        Assert.False(classPrincipal.VerificaValorUniqueKey("consumidor", "cpf_cnpj", "390.533.447-05", " AND id <> 9978"))
         Assert.True(classPrincipal.VerificaValorUniqueKey("consumidor", "id", "9978"))
         Assert.False(classPrincipal.VerificaValorUniqueKey("consumidor", "id", "abc"))
     End Sub
