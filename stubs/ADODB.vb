@@ -45,7 +45,6 @@ Namespace ADODB
 
     Public Enum FieldAttributeEnum
         adFldUpdatable = &H4
-        adFldFixed = &H10
         adFldIsNullable = &H20
         adFldMayBeNull = &H40
         adFldLong = &H80
@@ -77,16 +76,12 @@ Namespace ADODB
 
     ''' <summary>One error of the driver, or of ADO itself (NativeError 0).</summary>
     Public Class [Error]
-        Public Property Number As Integer
         Public Property Description As String
         Public Property NativeError As Integer
         Public Property SQLState As String
-        Public Property Source As String = "ADODB"
     End Class
 
     Public Class Errors
-        Implements IEnumerable
-
         Private ReadOnly lista As New List(Of [Error])
 
         Public ReadOnly Property Count As Integer
@@ -109,10 +104,6 @@ Namespace ADODB
         Friend Sub Add(ByVal e As [Error])
             lista.Add(e)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return lista.GetEnumerator()
-        End Function
     End Class
 
     Public Class Connection
@@ -226,13 +217,13 @@ Namespace ADODB
             Dim odbcEx As OdbcException = TryCast(If(TypeOf ex Is OdbcException, ex, ex.InnerException), OdbcException)
             If odbcEx Is Nothing Then Return Registra(-2147467259, ex.Message)
             For Each e As OdbcError In odbcEx.Errors
-                Errors.Add(New [Error] With {.Number = -2147467259, .Description = e.Message, .NativeError = e.NativeError, .SQLState = e.SQLState, .Source = e.Source})
+                Errors.Add(New [Error] With {.Description = e.Message, .NativeError = e.NativeError, .SQLState = e.SQLState})
             Next
             Return New COMException(odbcEx.Errors(0).Message, -2147467259)
         End Function
 
         Friend Function Registra(ByVal numero As Integer, ByVal texto As String) As COMException
-            Errors.Add(New [Error] With {.Number = numero, .Description = texto, .SQLState = ""})
+            Errors.Add(New [Error] With {.Description = texto, .SQLState = ""})
             Return Falha(numero, texto)
         End Function
     End Class

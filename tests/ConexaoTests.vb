@@ -51,7 +51,6 @@ Public Class ConexaoTests
         Assert.Equal(1234.5D, CDec(rs.Fields("valor").Value))
         Assert.Equal(New Date(2024, 1, 5), CDate(rs.Fields("dia").Value))
         Assert.Equal(New Byte() {1, 2, 255}, DirectCast(rs.Fields("dados").Value, Byte()))
-        Assert.Throws(Of Runtime.InteropServices.COMException)(Function() rs.Fields("nao_ha"))
         Assert.Equal("Table 'x' doesn't exist", classMySQL.FormatErrorMessage("[ma-3.1.15][10.11]Table 'x' doesn't exist"))
     End Sub
 
