@@ -51,6 +51,14 @@ Public Class ConexaoTests
         Assert.Equal(1234.5D, CDec(rs.Fields("valor").Value))
         Assert.Equal(New Date(2024, 1, 5), CDate(rs.Fields("dia").Value))
         Assert.Equal(New Byte() {1, 2, 255}, DirectCast(rs.Fields("dados").Value, Byte()))
+        ' What Executar writes comes back the same.
+        Assert.True(classMySQL.Executar("INSERT INTO rastreamento SET data = '2024-01-05 10:30:00', descricao = X'0102FF', login_usuario = 'João Ação', cod_usuario = NULL, versao = 'teste-ida-volta'"))
+        rs = New ADODB.Recordset
+        Assert.True(classMySQL.Consultar("SELECT data, descricao, login_usuario, cod_usuario FROM rastreamento WHERE versao = 'teste-ida-volta' ORDER BY id DESC LIMIT 1", rs))
+        Assert.Equal(New Date(2024, 1, 5, 10, 30, 0), CDate(rs.Fields("data").Value))
+        Assert.Equal(New Byte() {1, 2, 255}, DirectCast(rs.Fields("descricao").Value, Byte()))
+        Assert.Equal("João Ação", rs.Fields("login_usuario").Value)
+        Assert.IsType(Of DBNull)(rs.Fields("cod_usuario").Value)
         Assert.Equal("Table 'x' doesn't exist", classMySQL.FormatErrorMessage("[ma-3.1.15][10.11]Table 'x' doesn't exist"))
     End Sub
 
