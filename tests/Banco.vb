@@ -30,19 +30,19 @@ Public Module Banco
 
     ''' <summary>Runs a statement with parameters (?) on the tests' own session.</summary>
     Public Function Sql(ByVal comando As String, ParamArray valores() As Object) As Integer
-        Using cmd = Comando_(comando, valores)
+        Using cmd = NovoComando(comando, valores)
             Return cmd.ExecuteNonQuery()
         End Using
     End Function
 
     ''' <summary>The first column of the first row of a query on the tests' own session.</summary>
     Public Function Valor(ByVal comando As String, ParamArray valores() As Object) As Object
-        Using cmd = Comando_(comando, valores)
+        Using cmd = NovoComando(comando, valores)
             Return cmd.ExecuteScalar()
         End Using
     End Function
 
-    Private Function Comando_(ByVal comando As String, ByVal valores() As Object) As OdbcCommand
+    Private Function NovoComando(ByVal comando As String, ByVal valores() As Object) As OdbcCommand
         If odbc Is Nothing Then
             odbc = New OdbcConnection("Driver={" & Driver & "};Server=" & Host & ";Port=3306;Database=" & Base & ";User=" & Usuario & ";Password=" & Senha & ";")
             odbc.Open()
