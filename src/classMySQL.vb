@@ -630,6 +630,7 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
             .CommandText = sql
             .ExecuteNonQuery()
         End With
+        Return True
     End Function
 #End Region
 

@@ -431,7 +431,7 @@ Partial Public Class classPrincipal
         Try
             ' The next sub_protocolo is the current maximum plus one, or 1 when the protocol has
             ' no entries yet. The value is also handed back through Id_Sub_Protocolo.
-            Id_sub = GetValorCampoTabela("IFNULL(MAX(`sub_protocolo`), 0) + 1", "`atendimento_comercial`", "`protocolo` = " & Id_Protocolo, 1, True, "")
+            Id_sub = GetValorCampoTabela("IFNULL(MAX(`sub_protocolo`), 0) + 1", strBD_LinkCenter & ".`atendimento_comercial`", "`protocolo` = " & Id_Protocolo, 1, True, "")
             Id_Sub_Protocolo = Id_sub
             Sql = " INSERT INTO " & strBD_LinkCenter & ".`atendimento_comercial` " &
             "SET " &

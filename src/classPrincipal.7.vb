@@ -360,7 +360,7 @@ Partial Public Class classPrincipal
                      "'"
                 Case "hora"
                     strSqlValor = strSqlValor & "'" & _
-                     Format(CDate(IIf(IsDate(column_value), column_value, "01/01/1951 00:00:00")), "hh:mm:ss") & _
+                     Format(CDate(IIf(IsDate(column_value), column_value, "01/01/1951 00:00:00")), "HH:mm:ss") & _
                      "'"
                 Case "data_hora"
                     strSqlValor = strSqlValor & "'" & _

@@ -90,7 +90,7 @@ Partial Public Class classPrincipal
                                 vstr_Campo = IIf(IsDBNull(.Fields("COLUMN_NAME").Value), "", .Fields("COLUMN_NAME").Value)
                                 ' The id is appended as a number, so pdbl_Id 42 on column
                                 ' id_cliente gives the condition id_cliente=42.
-                                vlog_Em_Uso = VerificaRegistroTabela(vstr_Campo, vstr_Tabela, vstr_Campo & "=" & pdbl_Id)
+                                vlog_Em_Uso = VerificaRegistroTabela(vstr_Campo, pstr_Base_Dados & "." & vstr_Tabela, vstr_Campo & "=" & pdbl_Id)
                                 If vlog_Em_Uso Then
                                     ' Moving to the last row lets the following MoveNext reach
                                     ' EOF, so the loop stops at the first referencing table and
@@ -166,14 +166,14 @@ Partial Public Class classPrincipal
         Dim dt As New DataTable
         Dim iLoop As Integer
         If rst IsNot Nothing Then
-            ' An empty recordset yields a table with no columns at all. Rows are read from the
+            ' An empty recordset yields a table with its columns and no rows. Rows are read from the
             ' current position to EOF, and the recordset is left open.
-            If Not rst.EOF Then
-                'Laço para criar as colunas no Datatable 
-                For iLoop = 0 To rst.Fields.Count - 1
-                    dt.Columns.Add(rst.Fields(iLoop).Name, GetType(Object))
-                Next
+            'Laço para criar as colunas no Datatable 
+            For iLoop = 0 To rst.Fields.Count - 1
+                dt.Columns.Add(rst.Fields(iLoop).Name, GetType(Object))
+            Next
 
+            If Not rst.EOF Then
                 'Laço para adicionar as linhas da consulta 
                 Do While Not rst.EOF
                     Dim myRow As DataRow

@@ -344,13 +344,13 @@ Partial Public Class classPrincipal
 
         Dim string_sql As String
 
-        string_sql = "DROP TEMPORARY TABLE IF EXISTS `" & pTabela & "_temp`;"
+        string_sql = "DROP TEMPORARY TABLE IF EXISTS " & pTabela & "_temp;"
         Call classMySQL.Executar(string_sql, True, True, 0)
 
-        string_sql = "CREATE TEMPORARY TABLE `" & pTabela & "_temp` LIKE " & pTabela & ";"
+        string_sql = "CREATE TEMPORARY TABLE " & pTabela & "_temp LIKE " & pTabela & ";"
         Call classMySQL.Executar(string_sql, True, True, 0)
 
-        string_sql = "INSERT INTO `" & pTabela & "_temp` SELECT * FROM `" & pTabela & "` WHERE " & pChave & ";"
+        string_sql = "INSERT INTO " & pTabela & "_temp SELECT * FROM " & pTabela & " WHERE " & pChave & ";"
         Call classMySQL.Executar(string_sql, True, True, 0)
 
     End Sub

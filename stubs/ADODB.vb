@@ -178,6 +178,10 @@ Namespace ADODB
                         While leitor.Read()
                             Dim valores(leitor.FieldCount - 1) As Object
                             leitor.GetValues(valores)
+                            ' ADO hands a TIME (adDBTime) as a Date: the time of day on 30/12/1899.
+                            For j As Integer = 0 To valores.Length - 1
+                                If TypeOf valores(j) Is TimeSpan Then valores(j) = New Date(1899, 12, 30).Add(DirectCast(valores(j), TimeSpan))
+                            Next
                             linhas.Add(valores)
                         End While
                         Return True

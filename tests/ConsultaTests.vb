@@ -121,6 +121,9 @@ Public Class ConsultaTests
         Assert.False(classPrincipal.VerificaValorUniqueKey("consumidor", "cpf_cnpj", "390.533.447-05", " AND id <> 9978"))
         Assert.True(classPrincipal.VerificaValorUniqueKey("consumidor", "id", "9978"))
         Assert.False(classPrincipal.VerificaValorUniqueKey("consumidor", "id", "abc"))
+        Sql("CREATE TABLE IF NOT EXISTS turno (id INT PRIMARY KEY, inicio TIME)")
+        Sql("REPLACE INTO turno VALUES (2, '14:30:00')")
+        Assert.True(classPrincipal.VerificaValorUniqueKey("turno", "inicio", "14:30:00"))
     End Sub
 
     <Fact>
@@ -134,5 +137,14 @@ Public Class ConsultaTests
         Assert.False(classPrincipal.Verifica_Registro_Em_Uso("modulos", "`consumidor`", 9979, {"uc"}))
         Assert.Equal("Unidades consumidoras", classPrincipal.VerificaResgistroChaveEstrangeira(9979, "consumidor"))
         Assert.Equal("", classPrincipal.VerificaResgistroChaveEstrangeira(9980, "consumidor"))
+        ' Another database: the referring table is read there.
+        Sql("CREATE DATABASE IF NOT EXISTS outrobanco")
+        Sql("CREATE TABLE IF NOT EXISTS outrobanco.fornecedor (id INT PRIMARY KEY)")
+        Sql("CREATE TABLE IF NOT EXISTS outrobanco.nota (id INT PRIMARY KEY, id_fornecedor INT, FOREIGN KEY (id_fornecedor) REFERENCES outrobanco.fornecedor (id))")
+        Sql("INSERT IGNORE INTO outrobanco.fornecedor VALUES (1)")
+        Sql("INSERT IGNORE INTO outrobanco.nota VALUES (1, 1)")
+        Dim emUso As Boolean
+        Assert.Empty(Mensagens(Sub() emUso = classPrincipal.Verifica_Registro_Em_Uso("outrobanco", "fornecedor", 1)))
+        Assert.True(emUso)
     End Sub
 End Class

@@ -29,6 +29,9 @@ Public Class GradeTests
             Dim textos = Mensagens(Sub() classMySQL.FillDataGrid("SELECT * FROM nao_existe", dgv))
             Assert.Single(textos)
             Assert.Equal(3, dgv.Rows.Count)
+            classMySQL.FillDataGrid("SELECT id, descricao FROM regional WHERE id = 0", dgv)
+            Assert.Equal({"id", "descricao"}, Colunas(dgv))
+            Assert.Equal(0, dgv.Rows.Count)
         End Using
     End Sub
 
@@ -47,6 +50,8 @@ Public Class GradeTests
             Assert.Equal(3, dgv.Rows.Count)
             Assert.NotEqual(Color.Blue.ToArgb(), DirectCast(dgv.Rows(1).Cells("Situacao").Value, Bitmap).GetPixel(8, 8).ToArgb())
             Assert.Equal(Color.Blue.ToArgb(), DirectCast(dgv.Rows(0).Cells("Situacao").Value, Bitmap).GetPixel(8, 8).ToArgb())
+            Assert.Empty(Mensagens(Sub() classMySQL.FillDataGridNovo("SELECT id, descricao, 0 AS sit FROM regional WHERE id = 0", dgv, imagens)))
+            Assert.Equal({"Situacao", "id", "descricao"}, Colunas(dgv))
         End Using
     End Sub
 
@@ -75,6 +80,16 @@ Public Class GradeTests
             Assert.Equal("Descrição", dgv.Columns("descricao").HeaderText)
             Assert.Equal(DataGridViewContentAlignment.MiddleRight, dgv.Columns("id").DefaultCellStyle.Alignment)
             Assert.True(dgv.Columns("descricao").ReadOnly)
+            ' A NULL shows as an empty cell in a date or number column; a TIME is the time of day on 30/12/1899.
+            Sql("DELETE FROM os WHERE id = '880301'")
+            Sql("INSERT INTO os (id, id_sub) VALUES ('880301', 1)")
+            ClassDataGridView.Carrega_DataGriView(dgv, "os", "id = '880301'", {{"OS", "E"}, {"Prazo", "D"}, {"Conclusão", "C"}}, {"id", "prazo", "data_conclusao"})
+            Assert.Equal("", dgv.Rows(0).Cells("data_conclusao").FormattedValue)
+            Assert.Equal("", dgv.Rows(0).Cells("prazo").FormattedValue)
+            Sql("CREATE TABLE IF NOT EXISTS turno (id INT PRIMARY KEY, inicio TIME)")
+            Sql("REPLACE INTO turno VALUES (1, '07:30:00')")
+            ClassDataGridView.Carrega_DataGriView(dgv, "turno", "id = 1", {{"Turno", "D"}, {"Início", "C"}}, {"id", "inicio"})
+            Assert.Equal(#12/30/1899 7:30:00 AM#, dgv.Rows(0).Cells("inicio").Value)
         End Using
     End Sub
 
@@ -158,9 +173,6 @@ Public Class GradeTests
         Assert.Equal({"Codigo", "Descricao"}, tabela.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
         Assert.Equal({"NORTE", "OESTE", "SUL"}, tabela.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Descricao"))).ToArray())
         Assert.Equal("Codigo", coluna.ValueMember)
-        Dim rs As New ADODB.Recordset
-        classMySQL.Consultar("SELECT id FROM regional WHERE id = 0", rs)
-        Assert.Equal(0, classPrincipal.Convert_Record_Set_To_DataTable(rs).Columns.Count)
     End Sub
 
     <Fact>

@@ -23,6 +23,8 @@ Public Class OsTests
         Assert.True(classPrincipal.Inserir_Registro_Atendimento_Comercial(880201, "30.01", "A", sub1, 9991, "Ana", 9991, "UC Ana", 0, "", "d'água", "Telefone"))
         Assert.Equal(1, sub1)
         Assert.Equal("1 dágua NULL", Valor("SELECT CONCAT_WS(' ', sub_protocolo, observacao, IFNULL(id_reclamante, 'NULL')) FROM linkcenter.atendimento_comercial WHERE protocolo = '880201'"))
+        Assert.True(classPrincipal.Inserir_Registro_Atendimento_Comercial(880201, "30.01", "F", sub1))
+        Assert.Equal(2, sub1)
 
         Dim subs As New List(Of Integer)
         For Each evento In {"A", "A", "F"}

@@ -35,6 +35,15 @@ Public Class RastreamentoTests
             "I " & Tamanho("`id`=`9981`|`descricao`=`Norte`|") & " modulos 5 ana",
             "U " & Tamanho("`descricao` de: `Norte` para: `Leste`|") & " modulos 5 ana",
             "D " & Tamanho("`id`=`9981`|`descricao`=`Leste`|") & " modulos 5 ana"}, Rastros(inicio))
+        ' A table named with its database: the copy lies in that database, which is also the one tracked.
+        Sql("REPLACE INTO medicao.medidor (id, numero) VALUES (9981, 'N1')")
+        inicio = CInt(Valor("SELECT COALESCE(MAX(id), 0) FROM nss.rastreamento"))
+        Assert.Empty(Mensagens(Sub()
+                                   classPrincipal.GravarNovoRastreamento("medicao.medidor", "id = 9981", "I", "modulos")
+                                   classMySQL.Executar("UPDATE medicao.medidor SET numero = 'N2' WHERE id = 9981")
+                                   classPrincipal.GravarNovoRastreamento("medicao.medidor", "id = 9981", "U", "modulos")
+                               End Sub))
+        Assert.Equal("I medicao,U medicao", Valor("SELECT GROUP_CONCAT(CONCAT(tipo, ' ', banco) ORDER BY id) FROM nss.rastreamento WHERE tabela = 'medicao.medidor' AND id > ?", inicio))
     End Sub
 
     <Fact>
