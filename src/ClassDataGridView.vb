@@ -163,7 +163,7 @@ Public Class ClassDataGridView
                                 ' Fields are matched to columns by name. A null value is written
                                 ' as an empty string in a text column and as DBNull (an empty
                                 ' cell) in a date, number or bit column.
-                                idtr_Registros(mysqlRs_Dados.Fields(f).Name) = IIf(IsDBNull(mysqlRs_Dados.Fields(f).Value), IIf(idtr_Registros.Table.Columns(mysqlRs_Dados.Fields(f).Name).DataType Is GetType(String), "", DBNull.Value), mysqlRs_Dados.Fields(f).Value)
+                                idtr_Registros(mysqlRs_Dados.Fields(f).Name) = IIf(IsDBNull(mysqlRs_Dados.Fields(f).Value) AndAlso idtr_Registros.Table.Columns(mysqlRs_Dados.Fields(f).Name).DataType Is GetType(String), "", mysqlRs_Dados.Fields(f).Value)
                             Next
                             idts_Dados.Tables(0).Rows.Add(idtr_Registros)
                             ' Marks the rows as unchanged, so the table carries no pending

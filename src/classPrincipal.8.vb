@@ -168,12 +168,12 @@ Partial Public Class classPrincipal
         If rst IsNot Nothing Then
             ' An empty recordset yields a table with its columns and no rows. Rows are read from the
             ' current position to EOF, and the recordset is left open.
-            'Laço para criar as colunas no Datatable 
-            For iLoop = 0 To rst.Fields.Count - 1
-                dt.Columns.Add(rst.Fields(iLoop).Name, GetType(Object))
-            Next
+            If rst.Fields.Count > 0 Then
+                'Laço para criar as colunas no Datatable 
+                For iLoop = 0 To rst.Fields.Count - 1
+                    dt.Columns.Add(rst.Fields(iLoop).Name, GetType(Object))
+                Next
 
-            If Not rst.EOF Then
                 'Laço para adicionar as linhas da consulta 
                 Do While Not rst.EOF
                     Dim myRow As DataRow
