@@ -76,19 +76,11 @@ Namespace ADODB
 
     ''' <summary>One error of the driver, or of ADO itself (NativeError 0).</summary>
     Public Class [Error]
-        Public Property Description As String
         Public Property NativeError As Integer
-        Public Property SQLState As String
     End Class
 
     Public Class Errors
         Private ReadOnly lista As New List(Of [Error])
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return lista.Count
-            End Get
-        End Property
 
         Default Public ReadOnly Property Item(ByVal index As Integer) As [Error]
             Get
@@ -221,13 +213,13 @@ Namespace ADODB
             Dim odbcEx As OdbcException = TryCast(If(TypeOf ex Is OdbcException, ex, ex.InnerException), OdbcException)
             If odbcEx Is Nothing Then Return Registra(-2147467259, ex.Message)
             For Each e As OdbcError In odbcEx.Errors
-                Errors.Add(New [Error] With {.Description = e.Message, .NativeError = e.NativeError, .SQLState = e.SQLState})
+                Errors.Add(New [Error] With {.NativeError = e.NativeError})
             Next
             Return New COMException(odbcEx.Errors(0).Message, -2147467259)
         End Function
 
         Friend Function Registra(ByVal numero As Integer, ByVal texto As String) As COMException
-            Errors.Add(New [Error] With {.Description = texto, .SQLState = ""})
+            Errors.Add(New [Error])
             Return Falha(numero, texto)
         End Function
     End Class
@@ -236,13 +228,6 @@ Namespace ADODB
         Public Property ActiveConnection As Connection
         Public Property CommandType As CommandTypeEnum = CommandTypeEnum.adCmdText
         Public Property CommandText As String = ""
-
-        ''' <summary>A command runs at once, so it is never left executing.</summary>
-        Public ReadOnly Property State As ObjectStateEnum
-            Get
-                Return ObjectStateEnum.adStateClosed
-            End Get
-        End Property
     End Class
 
     Public Class Field
