@@ -22,7 +22,9 @@ Public Class classFTP
             requestFtp.Method = WebRequestMethods.Ftp.UploadFile
             requestFtp.UseBinary = True
 
-            file = New FileStream(arg_Path_Arquivo, FileMode.Open)
+            ' Read access only, so a read-only file or one that another process holds open for
+            ' reading is sent as well.
+            file = New FileStream(arg_Path_Arquivo, FileMode.Open, FileAccess.Read)
             reader = New BinaryReader(file)
             ' The whole file is read into memory. A length above Integer.MaxValue overflows here
             ' and ends in the failure path.

@@ -27,9 +27,13 @@ Public Class classFatWin
             Else
                 ' strSQL is still empty here, so the log carries only the message.
                 GravaErro("[FW_ATUALIZARHISTORICOUNIDADE] Não encontrado dados para atualização do Fatwin. ID UC: " & id_uc, strSQL)
+                MysqlRS_FW.Close()
                 Exit Sub
             End If
             MysqlRS_FW.Close()
+        Else
+            ' A failed lookup (already shown and logged by Consultar) updates nothing.
+            Exit Sub
         End If
 
         ' A message that already starts with "[" is taken as stamped. Any other message gets

@@ -66,8 +66,8 @@ Public Class classMySQL
                 ";Server=" + dbHostname + ";Port=" & dbPort & ";Database=" + dbDatabase + ";User=" & dbUsername & "; Password=" & dbPassword & ";Option=" & CType(2091, String) & ";"
 
             dbConnection.Open()
-            ' Resetting the shared counter here gives every later loss of connection a fresh set
-            ' of reconnect attempts.
+            ' Resetting the shared counter here gives a caller's own connect a fresh set of
+            ' reconnect attempts. Tenta_Reconectar puts its own count back after this call.
             pint_Contador_Tentativa_Conexao = 0
             Return True
         Catch ex As Exception
@@ -105,15 +105,16 @@ Sair:
                 .Open(dbCommand)
             End With
 
+            pint_Contador_Tentativa_Conexao = 0
             Return True
         Catch ex As Exception
             ' Connection loss is recognised by the server's message text or by native error 2006.
             ' Only these errors take the reconnect path; every other error is reported below.
-            If (ex.Message.ToLower.Contains("mysql server has gone away")) Or (dbConnection.Errors(0).NativeError = 2006) Or (ex.Message.ToLower.Contains("lost connection")) Then
+            If (ex.Message.ToLower.Contains("mysql server has gone away")) Or (dbConnection.Errors.Count > 0 AndAlso dbConnection.Errors(0).NativeError = 2006) Or (ex.Message.ToLower.Contains("lost connection")) Then
                 If Tenta_Reconectar() Then
                     ' After a reconnect the same statement is resent with the same recordset and
-                    ' flags. The number of reconnect attempts is bounded by Tenta_Reconectar,
-                    ' whose counter goes back to 0 on each successful connect.
+                    ' flags. The number of reconnects is bounded by Tenta_Reconectar, whose
+                    ' counter goes back to 0 only once a statement succeeds.
                     Return Consultar(sql, rs, pExibirMsgErro, pGravarErro)
                 Else
                     MessageBox.Show("A conexão com o banco de dados MySQL foi perdida!" + vbCrLf +
@@ -128,14 +129,11 @@ Sair:
             Else
                 If pExibirMsgErro Then
                     MessageBox.Show("Erro ao consultar a expressão SQL, mensagem do banco de dados: " & ex.Message, classPrincipal.strTituloMensagem, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                End If
 
-                    ' Logging sits inside the display check, so with pExibirMsgErro False nothing
-                    ' is written even when pGravarErro is True. Executar checks the two flags
-                    ' independently.
-                    If pGravarErro Then
-                        classPrincipal.GravaErro("Erro na função Consultar(" & classPrincipal.strBancoDados & "): " & ex.Message, sql)
-                    End If
-
+                ' As in Executar, the two flags are checked independently.
+                If pGravarErro Then
+                    classPrincipal.GravaErro("Erro na função Consultar(" & classPrincipal.strBancoDados & "): " & ex.Message, sql)
                 End If
                 Return False
             End If
@@ -149,9 +147,10 @@ Sair:
         Try
             dbConnection.Execute(sql, pRecordsAffected)
 
+            pint_Contador_Tentativa_Conexao = 0
             Return True
         Catch ex As Exception
-            If (ex.Message.ToLower.Contains("mysql server has gone away")) Or (dbConnection.Errors(0).NativeError = 2006) Or (ex.Message.ToLower.Contains("lost connection")) Then
+            If (ex.Message.ToLower.Contains("mysql server has gone away")) Or (dbConnection.Errors.Count > 0 AndAlso dbConnection.Errors(0).NativeError = 2006) Or (ex.Message.ToLower.Contains("lost connection")) Then
                 If Tenta_Reconectar() Then
                     Return Executar(sql, pExibirMensagemErro, pGravarErro, pRecordsAffected)
                 Else
@@ -178,12 +177,14 @@ Sair:
         End Try
     End Function
     ''' <summary>
-    ''' Allows three failed Conectar attempts per connection loss. The counter goes 0, 1, 2, and
-    ''' once it reaches 3 the next call returns False. It reconnects with the settings stored in
-    ''' classPrincipal.
+    ''' Allows three Conectar attempts, failed or not, until a statement succeeds again, so a
+    ''' statement that drops every new connection is resent at most three times. The counter goes
+    ''' 0, 1, 2, and once it reaches 3 the next call returns False. It reconnects with the settings
+    ''' stored in classPrincipal.
     ''' </summary>
     Public Shared Function Tenta_Reconectar() As Boolean
         If (pint_Contador_Tentativa_Conexao) < 3 Then
+            Dim lint_Tentativas As Integer = pint_Contador_Tentativa_Conexao + 1
             If (dbConnection.State) = 1 Then
                 dbConnection.Close()
             End If
@@ -191,7 +192,7 @@ Sair:
                 pint_Contador_Tentativa_Conexao = pint_Contador_Tentativa_Conexao + 1
                 Return Tenta_Reconectar()
             Else
-                pint_Contador_Tentativa_Conexao = 0
+                pint_Contador_Tentativa_Conexao = lint_Tentativas
                 Return True
             End If
 
@@ -228,7 +229,7 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
 
         For l = 1 To pMessage.Length
             If Mid(pMessage, l, 1) = "[" Then
-                Do While Mid(pMessage, l, 1) <> "]"
+                Do While l <= pMessage.Length AndAlso Mid(pMessage, l, 1) <> "]"
                     l += 1
                 Loop
             Else
@@ -648,7 +649,7 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
             pathString = "START TRANSACTION;"
             ' Executar reports its own errors and returns False rather than throwing, so this
             ' Catch sees only what escapes it.
-            Executar(pathString)
+            If Not Executar(pathString) Then Return False
 
         Catch ex As Exception
             Return False
@@ -662,7 +663,7 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
 
         Try
             pathString = "COMMIT;"
-            Executar(pathString)
+            If Not Executar(pathString) Then Return False
 
         Catch ex As Exception
             Return False
@@ -676,7 +677,7 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
 
         Try
             pathString = "ROLLBACK;"
-            Executar(pathString)
+            If Not Executar(pathString) Then Return False
 
         Catch ex As Exception
             Return False

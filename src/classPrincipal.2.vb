@@ -364,7 +364,17 @@ Partial Public Class classPrincipal
             Dim MyResponse As System.Net.HttpWebResponse = MyRequest.GetResponse
             Dim ArqRemoto As System.IO.Stream = MyResponse.GetResponseStream
             ArqRemoto.ReadTimeout = 10000
-            Dim ByteBuffer(MyResponse.ContentLength) As Byte
+            Dim Tamanho As Long = MyResponse.ContentLength
+            If Tamanho < 0 Then
+                ' Sem Content-Length (-1) a resposta é lida inteira antes, para saber o tamanho.
+                Dim Copia As New System.IO.MemoryStream
+                ArqRemoto.CopyTo(Copia)
+                ArqRemoto.Close()
+                Copia.Position = 0
+                ArqRemoto = Copia
+                Tamanho = Copia.Length
+            End If
+            Dim ByteBuffer(Tamanho) As Byte
             Dim Final As Integer = ByteBuffer.Length
             Dim Obtido As Integer = 0
 
@@ -486,7 +496,7 @@ Partial Public Class classPrincipal
 
         If Len(sTMP_) = 4 Then
             If Val(Strings.Right(sTMP_, 2)) > 50 Then
-                sTMP_ = Format((Val(sTMP_ / 100) + 1), "00")
+                sTMP_ = Format(Val(sTMP_ / 100), "00")
             Else
                 sTMP_ = Strings.Left(sTMP_, 2)
             End If

@@ -459,9 +459,9 @@ RKXErr:
                             Dim i As Integer = 0
                             'COLOCAR NA COLEÇÃO APENAS O RESULTADO ESPERADO
                             For i = 0 To Regex.Matches(My.Computer.FileSystem.ReadAllText(fi.FullName), pattern).Count - 1
-                                ' The alias is the trimmed match up to its first space: "\n  ORCL
-                                ' = (" gives "ORCL".
-                                colTNSNames.Add(Regex.Matches(My.Computer.FileSystem.ReadAllText(fi.FullName), pattern)(i).Value.Trim().Substring(0, Regex.Matches(My.Computer.FileSystem.ReadAllText(fi.FullName), pattern)(i).Value.Trim().IndexOf(" ")))
+                                ' The alias is the match up to its equals sign, trimmed: "\n  ORCL
+                                ' = (" and "\nORCL=(" both give "ORCL".
+                                colTNSNames.Add(Regex.Matches(My.Computer.FileSystem.ReadAllText(fi.FullName), pattern)(i).Value.Split("="c)(0).Trim())
                             Next
 
                         Catch ex As Exception
@@ -524,10 +524,10 @@ RKXErr:
         With Adodb_RecordSet_Owner
             If IsDBNull(.Fields(Field_Image).Value) = False Then
                 Dim Foto() As Byte = .Fields(Field_Image).Value
+                ' As in GetImageFromBLOB, the stream stays open for the whole life of the Image.
                 Dim MemoryStramFoto As New IO.MemoryStream(Foto)
                 ToolStripButton_Owner.Image = Image.FromStream(MemoryStramFoto)
                 Foto = Nothing
-                MemoryStramFoto.Dispose()
             Else
                 ToolStripButton_Owner.Image = Nothing
             End If
@@ -540,10 +540,10 @@ RKXErr:
             ' A DBNull field clears the current image.
             If IsDBNull(.Fields(Field_Image).Value) = False Then
                 Dim Foto() As Byte = .Fields(Field_Image).Value
+                ' As in GetImageFromBLOB, the stream stays open for the whole life of the Image.
                 Dim MemoryStramFoto As New IO.MemoryStream(Foto)
                 PictureBox_Owner.Image = Image.FromStream(MemoryStramFoto)
                 Foto = Nothing
-                MemoryStramFoto.Dispose()
             Else
                 PictureBox_Owner.Image = Nothing
             End If

@@ -113,6 +113,7 @@ Partial Public Class classPrincipal
                     adoRs.MoveNext()
                 End While
             End If
+            adoRs.Close()
 
             ' Returns an empty list when there are no rows, and Nothing only when the query fails.
             Return mlstClasses
@@ -210,6 +211,7 @@ Partial Public Class classPrincipal
                 pComboBox.Items.Add(Format(adoRs.Fields("dia_vencimento").Value, "00"))
                 adoRs.MoveNext()
             End While
+            adoRs.Close()
 
             ' Selects automatically only when there is exactly one day to choose.
             If pComboBox.Items.Count = 1 Then pComboBox.SelectedIndex = 0

@@ -524,9 +524,12 @@ Partial Public Class classPrincipal
                                                             CDate(rst.Fields("data_conclusao").Value)) / 60 / 24
                                         End If
                                     Case DateInterval.Hour
-                                        ' For Hour, 2160 minutes gives 36 hours.
-                                        Return DateDiff(DateInterval.Minute, CDate(rstAuxiliar.Fields("data_conclusao").Value),
-                                                        CDate(rst.Fields("data_conclusao").Value)) / 60
+                                        ' For Hour, 2160 minutes gives 36 hours. As for Day, an order
+                                        ' with no completion date returns 0.
+                                        If Not rst.Fields("data_conclusao").Value.ToString = "" Then
+                                            Return DateDiff(DateInterval.Minute, CDate(rstAuxiliar.Fields("data_conclusao").Value),
+                                                            CDate(rst.Fields("data_conclusao").Value)) / 60
+                                        End If
                                 End Select
                             Else ' SE NAO TEVE REPROVNCAO E NAO TEM DATA DE CONCLUSAO
                                 Return 0

@@ -250,11 +250,13 @@ Partial Public Class classPrincipal
         Dim DataArray As New List(Of Date)
         Dim rs As New ADODB.Recordset
 
-        classMySQL.Consultar("SELECT * FROM `feriados` WHERE `data` >= '" & Format(adteVcto, "yyyy-MM-dd") & "' ", rs, True, True)
-        While rs.EOF = False
-            DataArray.Add(CDate(rs.Fields("data").Value))
-            rs.MoveNext()
-        End While
+        If classMySQL.Consultar("SELECT * FROM `feriados` WHERE `data` >= '" & Format(adteVcto, "yyyy-MM-dd") & "' ", rs, True, True) Then
+            While rs.EOF = False
+                DataArray.Add(CDate(rs.Fields("data").Value))
+                rs.MoveNext()
+            End While
+            rs.Close()
+        End If
         Return DataArray.ToArray
     End Function
 
@@ -488,8 +490,9 @@ Partial Public Class classPrincipal
 
         Dim mail = New MailMessage()
 
-        ' Credentials are sent only when the setting is exactly "S".
+        ' Credentials are sent only when the setting is exactly "S", and then only over SSL.
         If GetConfig("email.autenticacao", Nothing, "", "") = "S" Then
+            smtp.EnableSsl = True
             smtp.Credentials = New System.Net.NetworkCredential(CStr(GetConfig("email.Usuario", Nothing, "", "")), CStr(GetConfig("email.Senha", Nothing, "", "")))
         End If
 
@@ -504,9 +507,8 @@ Partial Public Class classPrincipal
         mail.Subject = assunto
         mail.Body = corpo_email
 
-        ' Any exception here is swallowed. That includes a Nothing array or a malformed address,
-        ' and it skips every recipient after that point. The message is still sent with whatever
-        ' recipients were added, plus the fixed Bcc.
+        ' A Nothing array or a malformed address stops here: nothing is sent and the problem is
+        ' returned.
         Try
             If email_cc.Length > 0 Then
                 For x As Integer = 0 To email_cc.Length - 1
@@ -524,6 +526,8 @@ Partial Public Class classPrincipal
                 Next
             End If
         Catch ex As Exception
+            mail.Dispose()
+            Return "Problemas ao enviar email: " & ex.Message
         End Try
         mail.Bcc.Add(New MailAddress("helpdesk@drarorix.example"))
 
@@ -532,6 +536,9 @@ Partial Public Class classPrincipal
             Return ""
         Catch ex As Exception
             Return "Problemas ao enviar email: " & ex.Message
+        Finally
+            mail.Dispose()
+            smtp.Dispose()
         End Try
 
     End Function

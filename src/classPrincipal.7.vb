@@ -103,6 +103,7 @@ Partial Public Class classPrincipal
                                 main_coluna_obrigatoria = False
                             End If
                         End If
+                        .Close()
                     End If
                 End With
             End If
@@ -136,6 +137,7 @@ Partial Public Class classPrincipal
                             If (.RecordCount > 0) Then
                                 main_table_comment = IIf(IsDBNull(.Fields("TABLE_COMMENT").Value), table_name, .Fields("TABLE_COMMENT").Value)
                             End If
+                            .Close()
                         End If
                     End With
                 End If
@@ -171,6 +173,7 @@ Partial Public Class classPrincipal
                         If (.RecordCount > 0) Then
                             main_column_comment = IIf(IsDBNull(.Fields("COLUMN_COMMENT").Value), column_name, .Fields("COLUMN_COMMENT").Value)
                         End If
+                        .Close()
                     End If
                 End With
             End If
@@ -268,7 +271,7 @@ Partial Public Class classPrincipal
                         'Verifica os resgistro existentes
                         If .RecordCount > 0 Then
                             'Definindo o tamanho do vetor de retorno
-                            ReDim main_primary_keys_table(.RecordCount)
+                            ReDim main_primary_keys_table(.RecordCount - 1)
                             While Not .EOF
                                 main_primary_keys_table(i) = IIf(IsDBNull(.Fields("COLUMN_NAME").Value), "", .Fields("COLUMN_NAME").Value)
                                 i += 1
@@ -308,7 +311,7 @@ Partial Public Class classPrincipal
                         'Verifica os resgistro existentes
                         If .RecordCount > 0 Then
                             'Definindo o tamanho do vetor de retorno
-                            ReDim main_primary_keys_table(.RecordCount)
+                            ReDim main_primary_keys_table(.RecordCount - 1)
                             While Not .EOF
                                 main_primary_keys_table(i) = IIf(IsDBNull(.Fields("COLUMN_NAME").Value), "", .Fields("COLUMN_NAME").Value)
                                 i += 1

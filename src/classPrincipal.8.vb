@@ -81,7 +81,11 @@ Partial Public Class classPrincipal
             If vstr_Lista_Tabelas.Trim <> "" Then
                 vstr_Sentenca_SQL = vstr_Sentenca_SQL & " AND TABLE_NAME NOT IN(" & vstr_Lista_Tabelas.Replace("`", "") & ")"
             End If
-            If classMySQL.Consultar(vstr_Sentenca_SQL, rst, True, True) Then
+            ' A failed query, like any error below, reports the record as in use, so that callers
+            ' don't delete or alter a record that may be referenced.
+            If Not classMySQL.Consultar(vstr_Sentenca_SQL, rst, True, True) Then
+                vlog_Em_Uso = True
+            Else
                 With rst
                     If .State = 1 Then
                         If .RecordCount > 0 Then
@@ -89,8 +93,9 @@ Partial Public Class classPrincipal
                                 vstr_Tabela = IIf(IsDBNull(.Fields("TABLE_NAME").Value), "", .Fields("TABLE_NAME").Value)
                                 vstr_Campo = IIf(IsDBNull(.Fields("COLUMN_NAME").Value), "", .Fields("COLUMN_NAME").Value)
                                 ' The id is appended as a number, so pdbl_Id 42 on column
-                                ' id_cliente gives the condition id_cliente=42.
-                                vlog_Em_Uso = VerificaRegistroTabela(vstr_Campo, pstr_Base_Dados & "." & vstr_Tabela, vstr_Campo & "=" & pdbl_Id)
+                                ' id_cliente gives the condition `id_cliente`=42. Names are quoted,
+                                ' so a database such as empresa-2024 is read as well.
+                                vlog_Em_Uso = VerificaRegistroTabela("`" & vstr_Campo & "`", "`" & pstr_Base_Dados & "`.`" & vstr_Tabela & "`", "`" & vstr_Campo & "`=" & pdbl_Id)
                                 If vlog_Em_Uso Then
                                     ' Moving to the last row lets the following MoveNext reach
                                     ' EOF, so the loop stops at the first referencing table and
@@ -106,14 +111,14 @@ Partial Public Class classPrincipal
             End If
             Verifica_Registro_Em_Uso = vlog_Em_Uso
         Catch ex As Exception
-            Verifica_Registro_Em_Uso = False
+            Verifica_Registro_Em_Uso = True
         Finally
             rst = Nothing
         End Try
     End Function
     Public Shared Function Clear_Charecter_Accented(ByVal [Value] As String) As String
         Try
-            Return Regex.Replace([Value], "[^\w\.@-\\%]", "")
+            Return Regex.Replace([Value], "[^\w\.@\-\\%]", "")
         Catch generatedExceptionName As Exception
             ' Regex.Replace throws on a Nothing input, which ends up here as an empty string.
             Return String.Empty
@@ -153,6 +158,7 @@ Partial Public Class classPrincipal
             .DataSource = Nothing
             If classMySQL.Consultar(strSQL, rsTemp, True, True) Then
                 .DataSource = Convert_Record_Set_To_DataTable(rsTemp)
+                rsTemp.Close()
             Else
                 .DataSource = Nothing
             End If

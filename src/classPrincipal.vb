@@ -399,7 +399,7 @@ Partial Public Class classPrincipal
                         sql = sql & "`form` = '" & Form.ActiveForm.Name & "', "
                     End If
                 Else
-                    sql = sql & "`form` = '" & Form.ActiveForm.Owner.Name & "', "
+                    sql = sql & "`form` = '" & If(Form.ActiveForm.Owner IsNot Nothing, Form.ActiveForm.Owner.Name, Form.ActiveForm.Name) & "', "
                 End If
             Else
                 sql = sql & "`form` = '', "
@@ -412,7 +412,9 @@ Partial Public Class classPrincipal
         sql = sql & "`nome_computador`='" & My.Computer.Name & "',"
         sql = sql & "`mac_address`='" & GetMacAddress() & "',"
         sql = sql & "`versao`='" & Application.ProductVersion & "'"
-        Call classMySQL.Executar(sql, True, True, 0)
+        ' A failure of this insert is shown but not logged, since logging it would call GravaErro
+        ' again without end.
+        Call classMySQL.Executar(sql, True, False, 0)
 
 
         Dim reg_connection As ADODB.Connection
@@ -442,17 +444,22 @@ Partial Public Class classPrincipal
             sql = sql & "`versao_odbc` = '', "
         End Try
         sql = sql & "`versao` = '" & Application.ProductVersion & "' "
+        ' The support server's user and password are the settings suporte.usuario and suporte.senha,
+        ' read with no message or log, so that a failure here can't call GravaErro again.
+        Dim rstSuporte As New ADODB.Recordset
+        Call classMySQL.Consultar("SELECT (SELECT `valor` FROM `configuracoes` WHERE `nome` = 'suporte.usuario') AS `usuario`, (SELECT `valor` FROM `configuracoes` WHERE `nome` = 'suporte.senha') AS `senha`", rstSuporte, False, False)
         Try
             With reg_connection
                 .Mode = ADODB.ConnectModeEnum.adModeReadWrite
                 .CursorLocation = ADODB.CursorLocationEnum.adUseServer
-                .ConnectionString = "Driver={MySQL ODBC 3.51 Driver};Server=errors.example;Port=3306;Database=suporte_timesheet;User=<DB_USER>; Password=<DB_PASSWORD>;Option=3;"
+                .ConnectionString = "Driver={MySQL ODBC 3.51 Driver};Server=errors.example;Port=3306;Database=suporte_timesheet;User=" & rstSuporte.Fields("usuario").Value & "; Password=" & rstSuporte.Fields("senha").Value & ";Option=3;"
+                rstSuporte.Close()
                 .Open()
                 .Execute("INSERT INTO `erro` SET " & sql)
                 .Close()
             End With
         Catch ex As Exception
-
+            If reg_connection.State = 1 Then reg_connection.Close()
         End Try
     End Sub
     Public Shared Sub GravaErroGeral(ByVal pDescricao As String)
@@ -471,7 +478,7 @@ Partial Public Class classPrincipal
                     sql = sql & "`form` = '" & Form.ActiveForm.Name & "', "
                 End If
             Else
-                sql = sql & "`form` = '" & Form.ActiveForm.Owner.Name & "', "
+                sql = sql & "`form` = '" & If(Form.ActiveForm.Owner IsNot Nothing, Form.ActiveForm.Owner.Name, Form.ActiveForm.Name) & "', "
             End If
         Catch ex As Exception
             sql = sql & "`form` = '', "
@@ -480,7 +487,9 @@ Partial Public Class classPrincipal
         sql = sql & "`nome_computador`='" & My.Computer.Name & "',"
         sql = sql & "`mac_address`='" & GetMacAddress() & "', "
         sql = sql & "`versao`='" & Application.ProductVersion & "'"
-        Call classMySQL.Executar(sql, True, True, 0)
+        ' A failure of this insert is shown but not logged, since logging it would call GravaErro
+        ' again without end.
+        Call classMySQL.Executar(sql, True, False, 0)
     End Sub
 #End Region
 

@@ -405,11 +405,13 @@ CREATE TABLE IF NOT EXISTS `contab`.`ctb_plano_contas` (
   `DESCRIÇÃO` VARCHAR(150)
 );
 
--- The settings that point at the module schemas ------------------------------------------------
+-- The settings that point at the module schemas and the support log server --------------------
 
 INSERT IGNORE INTO `configuracoes` (`nome`, `tipo`, `valor`, `descricao`) VALUES
   ('integracao.bd.medicao', 'string', 'medicao', 'Banco de dados da medição'),
   ('integracao.bd.fatwin', 'string', 'fatwin', 'Banco de dados do faturamento'),
   ('integracao.bd.linkcenter', 'string', 'linkcenter', 'Banco de dados do atendimento'),
   ('integracao.bd.contabilidade.plano_contas', 'string', 'plano_contas', 'Banco de dados do plano de contas'),
-  ('integracao.bd.contab', 'string', 'contab', 'Banco de dados da contabilidade');
+  ('integracao.bd.contab', 'string', 'contab', 'Banco de dados da contabilidade'),
+  ('suporte.usuario', 'string', '<DB_USER>', 'Usuário do servidor de log de suporte'),
+  ('suporte.senha', 'string', '<DB_PASSWORD>', 'Senha do servidor de log de suporte');

@@ -89,6 +89,12 @@ Namespace ADODB
             End Get
         End Property
 
+        Public ReadOnly Property Count As Integer
+            Get
+                Return lista.Count
+            End Get
+        End Property
+
         Public Sub Clear()
             lista.Clear()
         End Sub

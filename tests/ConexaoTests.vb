@@ -60,6 +60,12 @@ Public Class ConexaoTests
         Assert.Equal("João Ação", rs.Fields("login_usuario").Value)
         Assert.IsType(Of DBNull)(rs.Fields("cod_usuario").Value)
         Assert.Equal("Table 'x' doesn't exist", classMySQL.FormatErrorMessage("[ma-3.1.15][10.11]Table 'x' doesn't exist"))
+        ' A bracket that is never closed ends the message.
+        Dim semFim = Threading.Tasks.Task.Run(Function() classMySQL.FormatErrorMessage("Erro [sem fim"))
+        Assert.True(semFim.Wait(5000))
+        Assert.Equal("Erro ", semFim.Result)
+        ' An error that is not ADO's (here no recordset) leaves Errors empty: False, not an exception.
+        Assert.False(classMySQL.Consultar("SELECT 1", Nothing, False, False))
     End Sub
 
     <Fact>
@@ -86,6 +92,18 @@ Public Class ConexaoTests
         Assert.True(classMySQL.Consultar("SELECT CONNECTION_ID() AS id", rs))
         Assert.NotEqual(sessao, rs.Fields("id").Value)
         Assert.Equal(0, classMySQL.pint_Contador_Tentativa_Conexao)
+        ' A statement over the server's packet limit drops every new connection: it is resent
+        ' three times, then the loss is reported.
+        Dim grande As String = "SELECT '" & New String("a"c, 17 * 1024 * 1024) & "'"
+        Dim ok As Boolean = True
+        Dim textos = Mensagens(Sub() Assert.True(Threading.Tasks.Task.Run(Sub() ok = classMySQL.Consultar(grande, New ADODB.Recordset, False, False)).Wait(60000)))
+        ' That path's Application.Exit leaves a quit message, which would close the next message box at once.
+        Application.DoEvents()
+        Assert.False(ok)
+        Assert.Equal(3, classMySQL.pint_Contador_Tentativa_Conexao)
+        Assert.StartsWith("A conexão com o banco de dados MySQL foi perdida!", Assert.Single(textos))
+        classMySQL.Desconectar()
+        Conecta()
     End Sub
 
     <Fact>
@@ -117,6 +135,14 @@ Public Class ConexaoTests
         Assert.True(classMySQL.Commit())
         Assert.Equal(0, CInt(Valor("SELECT COUNT(*) FROM regional WHERE id = 9904")))
         Assert.Equal(1, CInt(Valor("SELECT COUNT(*) FROM regional WHERE id = 9905")))
+        ' With the connection closed each statement fails: False, after its message (and the
+        ' message of the error log's own insert, which is not logged again).
+        classMySQL.Desconectar()
+        Dim resultados As Boolean() = Nothing
+        Dim textos = Mensagens(Sub() Assert.True(Threading.Tasks.Task.Run(Sub() resultados = {classMySQL.StartTransaction(), classMySQL.Commit(), classMySQL.Rollback()}).Wait(30000)))
+        Conecta()
+        Assert.Equal({False, False, False}, resultados)
+        Assert.Equal(6, textos.Count)
     End Sub
 
     <Fact>

@@ -105,8 +105,8 @@ Public Class ConsultaTests
         Assert.Equal("Classes de consumo", classPrincipal.GetTableComment("classe"))
         Assert.Equal("", classPrincipal.GetTableComment("regional"))
         Assert.Equal("Descrição da classe", classPrincipal.GetColumnComment("classe", "descricao"))
-        Assert.Equal({"id", "id_sub", Nothing}, classPrincipal.GetPrimaryKeysTable("os"))
-        Assert.Equal({"cpf_cnpj", Nothing}, classPrincipal.GetUniqueKeysTable("consumidor"))
+        Assert.Equal({"id", "id_sub"}, classPrincipal.GetPrimaryKeysTable("os"))
+        Assert.Equal({"cpf_cnpj"}, classPrincipal.GetUniqueKeysTable("consumidor"))
         Assert.Null(classPrincipal.GetUniqueKeysTable("os"))
         Assert.Equal("decimal", classPrincipal.GetDataTypeColumnName("os", "prazo"))
         Assert.Equal("int", classPrincipal.GetDataTypeColumnName("medidor", "id", "medicao"))
@@ -145,6 +145,15 @@ Public Class ConsultaTests
         Sql("INSERT IGNORE INTO outrobanco.nota VALUES (1, 1)")
         Dim emUso As Boolean
         Assert.Empty(Mensagens(Sub() emUso = classPrincipal.Verifica_Registro_Em_Uso("outrobanco", "fornecedor", 1)))
+        Assert.True(emUso)
+        ' A database whose name needs quoting.
+        Sql("CREATE DATABASE IF NOT EXISTS `outro-banco`")
+        Sql("CREATE TABLE IF NOT EXISTS `outro-banco`.fornecedor (id INT PRIMARY KEY)")
+        Sql("CREATE TABLE IF NOT EXISTS `outro-banco`.nota (id INT PRIMARY KEY, id_fornecedor INT, FOREIGN KEY (id_fornecedor) REFERENCES `outro-banco`.fornecedor (id))")
+        Sql("INSERT IGNORE INTO `outro-banco`.fornecedor VALUES (1)")
+        Sql("INSERT IGNORE INTO `outro-banco`.nota VALUES (1, 1)")
+        emUso = False
+        Assert.Empty(Mensagens(Sub() emUso = classPrincipal.Verifica_Registro_Em_Uso("outro-banco", "fornecedor", 1)))
         Assert.True(emUso)
     End Sub
 End Class

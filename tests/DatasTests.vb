@@ -78,6 +78,9 @@ Public Class DatasTests
         Assert.Equal(48, classPrincipal.GetTempoAtendimento(880001, 1, DateInterval.Hour))
         Assert.Equal(0, classPrincipal.GetTempoAtendimento(880001, 1, DateInterval.Minute))
         Assert.Equal(0, classPrincipal.GetTempoAtendimento(880001, 2, DateInterval.Day))
+        ' An order not yet concluded gives 0 hours, as it gives 0 days.
+        Sql("UPDATE os SET data_conclusao = NULL WHERE id = '880001' AND id_sub = 1")
+        Assert.Equal(0, classPrincipal.GetTempoAtendimento(880001, 1, DateInterval.Hour))
         Assert.Equal(New Date(2031, 4, 14, 12, 0, 0), classPrincipal.GetDataConclusaoVistoria(880001, 1, 5))
         Assert.Equal(Date.MinValue, classPrincipal.GetDataConclusaoVistoria(880001, 1, 6))
     End Sub

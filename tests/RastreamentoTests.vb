@@ -60,6 +60,15 @@ Public Class RastreamentoTests
         classPrincipal.GravaErro(marca & " d'água", "SELECT 'x'")
         Assert.Equal("SELECT 'x'", Valor("SELECT `sql` FROM erro WHERE descricao = ?", marca & " d'água"))
         Assert.Equal("ana", Valor("SELECT login_usuario FROM suporte_timesheet.erro WHERE descricao = ?", marca & " d'água"))
+        ' The support server's login comes from the settings: with a wrong password nothing is written there.
+        Dim senha = Valor("SELECT valor FROM configuracoes WHERE nome = 'suporte.senha'")
+        Sql("UPDATE configuracoes SET valor = 'errada' WHERE nome = 'suporte.senha'")
+        Try
+            classPrincipal.GravaErro(marca & " sem suporte")
+        Finally
+            Sql("UPDATE configuracoes SET valor = ? WHERE nome = 'suporte.senha'", senha)
+        End Try
+        Assert.Equal(0, CInt(Valor("SELECT COUNT(*) FROM suporte_timesheet.erro WHERE descricao = ?", marca & " sem suporte")))
         classPrincipal.GravaErroGeral(marca & " geral")
         Assert.Equal("", Valor("SELECT form FROM erro WHERE descricao = ?", marca & " geral"))
     End Sub

@@ -51,6 +51,13 @@ Public Class ServidoresTests
         File.WriteAllText(anexo, "conteudo da fatura")
         Using servidor As New Servidor(587, "-m aiosmtpd -n -l 127.0.0.1:587 -c aiosmtpd.handlers.Mailbox " & caixa)
             Assert.Equal("", classPrincipal.EnviarEmail({"ana@cliente.example", Nothing}, anexo, "<p>Fatura de marco</p>", "Fatura 03/2031", {"rui@cliente.example"}))
+            ' A malformed copy address sends nothing and says so.
+            Assert.StartsWith("Problemas ao enviar email", classPrincipal.EnviarEmail({"ana@cliente.example"}, "", "<p>oi</p>", "Cópia", {"sem arroba", "rui@cliente.example"}))
+            ' Credentials go only over SSL, which this server doesn't offer.
+            classPrincipal.SetConfig("email.autenticacao", "String", "S")
+            classPrincipal.SetConfig("email.Usuario", "String", "faturamento")
+            classPrincipal.SetConfig("email.Senha", "String", "segredo")
+            Assert.StartsWith("Problemas ao enviar email", classPrincipal.EnviarEmail({"ana@cliente.example"}, "", "<p>oi</p>", "Com senha", {}))
         End Using
         Dim mensagem = File.ReadAllText(Directory.GetFiles(Path.Combine(caixa, "new")).Single())
         Assert.Contains("To: ana@cliente.example", mensagem)
@@ -79,6 +86,15 @@ Public Class ServidoresTests
             Assert.Equal("Progresso: 100.000 de 100.000 bytes.", progresso.Text)
             Assert.Contains("404", classPrincipal.DownloadFile("http://127.0.0.1:8731/nao_ha.bin", destino))
         End Using
+        ' A response without Content-Length is read to its end.
+        Dim script = Path.Combine(origem, "servidor.py")
+        File.WriteAllText(script, "import http.server as h" & vbLf & "class H(h.BaseHTTPRequestHandler):" & vbLf &
+                          "    def do_GET(self):" & vbLf & "        self.send_response(200); self.end_headers(); self.wfile.write(open('" & Path.Combine(origem, "setup.bin") & "', 'rb').read())" & vbLf &
+                          "h.HTTPServer(('127.0.0.1', 8732), H).serve_forever()" & vbLf)
+        Using servidor As New Servidor(8732, script)
+            Assert.Equal("", classPrincipal.DownloadFile("http://127.0.0.1:8732/setup.bin", destino))
+            Assert.Equal(bytes, File.ReadAllBytes(destino))
+        End Using
     End Sub
 
     <Fact>
@@ -90,7 +106,12 @@ Public Class ServidoresTests
         Using servidor As New Servidor(2121, "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -u envio -P segredo -d " & raiz)
             Assert.True(ftp.uploadArquivo("127.0.0.1:2121", "envio", "segredo", arquivo, "remessa.txt"))
             Assert.Equal(File.ReadAllBytes(arquivo), File.ReadAllBytes(Path.Combine(raiz, "remessa.txt")))
-            Dim ok As Boolean = True
+            Dim ok As Boolean = False
+            ' A file that another handle holds open for reading is sent as well.
+            Using aberto As New FileStream(arquivo, FileMode.Open, FileAccess.Read, FileShare.Read)
+                Assert.Empty(Mensagens(Sub() ok = ftp.uploadArquivo("127.0.0.1:2121", "envio", "segredo", arquivo, "aberto.txt")))
+            End Using
+            Assert.True(ok)
             Dim textos = Mensagens(Sub() ok = ftp.uploadArquivo("127.0.0.1:2121", "envio", "errada", arquivo, "outra.txt"))
             Assert.False(ok)
             Assert.Equal("Arquivo outra.txt não enviado!", Assert.Single(textos))
@@ -133,7 +154,8 @@ Public Class ServidoresTests
         Directory.CreateDirectory(Path.Combine(casa, "NETWORK", "ADMIN"))
         File.WriteAllText(Path.Combine(casa, "NETWORK", "ADMIN", "TNSNAMES.ORA"),
                           "# tnsnames.ora" & vbLf & "ORCL =" & vbLf & "  (DESCRIPTION = (ADDRESS = (HOST = 127.0.0.1)(PORT = 1521)))" & vbLf &
-                          "PROD.EMPRESA = (DESCRIPTION = (ADDRESS = (HOST = 127.0.0.1)(PORT = 1522)))" & vbLf)
+                          "PROD.EMPRESA = (DESCRIPTION = (ADDRESS = (HOST = 127.0.0.1)(PORT = 1522)))" & vbLf &
+                          "TESTE=(DESCRIPTION=(ADDRESS=(HOST=127.0.0.1)(PORT=1523)))" & vbLf)
         Dim drivers As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\ODBC\ODBCINST.INI\ODBC Drivers", True)
         Try
             Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ORACLE\KEY_OraClient11g_home1", "ORACLE_HOME", casa)
@@ -144,7 +166,7 @@ Public Class ServidoresTests
             Assert.Equal(casa, classPrincipal.GetOracleHome())
             Assert.Equal(casa & "\NETWORK\ADMIN\TNSNAMES.ORA", classPrincipal.GetTNSNAMESORACaminho())
             Dim nomes = New classPrincipal().LoadTNSNames()
-            Assert.Equal({"", "ORCL", "PROD.EMPRESA"}, nomes.Cast(Of String)().ToArray())
+            Assert.Equal({"", "ORCL", "PROD.EMPRESA", "TESTE"}, nomes.Cast(Of String)().ToArray())
         Finally
             drivers.DeleteValue("Microsoft ODBC for Oracle", False)
             Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\ORACLE", False)

@@ -10,6 +10,7 @@ Public Class TextoTests
     <InlineData(1, "Um Real")>
     <InlineData(0.01, "Um Centavo")>
     <InlineData(1.01, "Um Real e Um Centavo")>
+    <InlineData(1.2375, "Um Real e Vinte e Quatro Centavos")>
     <InlineData(1001, "Um Mil e Um Reais")>
     <InlineData(21000, "Vinte e Um Mil Reais")>
     <InlineData(1000000, "Um Milhão de Reais")>
@@ -47,7 +48,7 @@ Public Class TextoTests
     Public Sub Acentos_e_caracteres_especiais()
         Assert.Equal("Acao n o", classPrincipal.RemoveSpecialChar("Ação ñ º"))
         Assert.Equal("Sao Ñ cao", classPrincipal.Retira_Acentuacao("São Ñ ção"))
-        Assert.Equal("abc@d.e%ç", classPrincipal.Clear_Charecter_Accented("a b-c@d.e%ç!"))
+        Assert.Equal("ab-c@d.e%ç", classPrincipal.Clear_Charecter_Accented("a b-c@d.e%ç![]"))
         Assert.Equal("", classPrincipal.Clear_Charecter_Accented(Nothing))
     End Sub
 
