@@ -487,9 +487,7 @@ Partial Public Class classPrincipal
         sql = sql & "`nome_computador`='" & My.Computer.Name & "',"
         sql = sql & "`mac_address`='" & GetMacAddress() & "', "
         sql = sql & "`versao`='" & Application.ProductVersion & "'"
-        ' A failure of this insert is shown but not logged, since logging it would call GravaErro
-        ' again without end.
-        Call classMySQL.Executar(sql, True, False, 0)
+        Call classMySQL.Executar(sql, True, True, 0)
     End Sub
 #End Region
 
