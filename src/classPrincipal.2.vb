@@ -366,7 +366,7 @@ Partial Public Class classPrincipal
             ArqRemoto.ReadTimeout = 10000
             Dim Tamanho As Long = MyResponse.ContentLength
             If Tamanho < 0 Then
-                ' Sem Content-Length (-1) a resposta é lida inteira antes, para saber o tamanho.
+                ' Without a Content-Length (-1) the whole response is read first, to know its size.
                 Dim Copia As New System.IO.MemoryStream
                 ArqRemoto.CopyTo(Copia)
                 ArqRemoto.Close()

@@ -250,13 +250,13 @@ Partial Public Class classPrincipal
         Dim DataArray As New List(Of Date)
         Dim rs As New ADODB.Recordset
 
-        If classMySQL.Consultar("SELECT * FROM `feriados` WHERE `data` >= '" & Format(adteVcto, "yyyy-MM-dd") & "' ", rs, True, True) Then
-            While rs.EOF = False
-                DataArray.Add(CDate(rs.Fields("data").Value))
-                rs.MoveNext()
-            End While
-            rs.Close()
-        End If
+        classMySQL.Consultar("SELECT * FROM `feriados` WHERE `data` >= '" & Format(adteVcto, "yyyy-MM-dd") & "' ", rs, True, True)
+        ' As in VerificaFeriado, a failed query leaves the recordset closed and gives no dates.
+        While rs.State = 1 AndAlso rs.EOF = False
+            DataArray.Add(CDate(rs.Fields("data").Value))
+            rs.MoveNext()
+        End While
+        If rs.State = 1 Then rs.Close()
         Return DataArray.ToArray
     End Function
 
