@@ -145,9 +145,8 @@ Public Class ClassDataGridView
 
         If Consultar(strSQLView, mysqlRs_Dados, True, True) Then
             With mysqlRs_Dados
-                ' 1 is adStateOpen. A recordset that is not open leaves the grid with headers but
-                ' no rows.
-                If .State = 1 Then
+                ' A recordset that is not open leaves the grid with headers but no rows.
+                If .State = ADODB.ObjectStateEnum.adStateOpen Then
                     If .RecordCount > 0 Then
 
                         idts_Dados.Tables(0).BeginLoadData()

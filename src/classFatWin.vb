@@ -97,7 +97,7 @@ Public Class classFatWin
 
             If Consultar(strConsultaFW, MysqlRS_FW, True, True) Then
                 With MysqlRS_FW
-                    If .State = 1 Then
+                    If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If .RecordCount = 1 Then
                             If Not bolTabelaConfigNova Then
                                 strRetorno = Trim(IIf(IsDBNull(MysqlRS_FW.Fields("valorPar").Value), "", MysqlRS_FW.Fields("valorPar").Value))

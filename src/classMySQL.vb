@@ -185,7 +185,7 @@ Sair:
     Public Shared Function Tenta_Reconectar() As Boolean
         If (pint_Contador_Tentativa_Conexao) < 3 Then
             Dim lint_Tentativas As Integer = pint_Contador_Tentativa_Conexao + 1
-            If (dbConnection.State) = 1 Then
+            If dbConnection.State = ADODB.ObjectStateEnum.adStateOpen Then
                 dbConnection.Close()
             End If
             If Not Conectar(classPrincipal.mySqlHostName, classPrincipal.mySqlPort, classPrincipal.mySqlDataBase, classPrincipal.mySqlUserName, classPrincipal.mySqlPassWord) Then
@@ -521,9 +521,8 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
 
         Try
             With dbConnectionOracle
-                ' The connection is closed first so it can be reopened with new settings; 1 is
-                ' adStateOpen.
-                If (.State) = 1 Then
+                ' The connection is closed first so it can be reopened with new settings.
+                If .State = ADODB.ObjectStateEnum.adStateOpen Then
                     .Close()
                 End If
 
@@ -557,7 +556,7 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
     Public Shared Function DesconectarOracle() As Boolean
         Try
             With dbConnectionOracle
-                If (.State) = 1 Then
+                If .State = ADODB.ObjectStateEnum.adStateOpen Then
                     .Close()
                 End If
             End With
@@ -701,7 +700,7 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
 
             If Consultar("SHOW VARIABLES LIKE 'EVENT_SCHEDULER'", rs) Then
                 With rs
-                    If (.State) = 1 Then
+                    If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If (.RecordCount > 0) Then
                             ' SHOW VARIABLES returns a name column and a value column. Fields(1)
                             ' is the value, and NULL counts as OFF.

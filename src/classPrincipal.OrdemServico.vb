@@ -244,7 +244,7 @@ Partial Public Class classPrincipal
             Return ""
         End If
 
-        If rstDados.State = 1 Then rstDados.Close()
+        If rstDados.State = ADODB.ObjectStateEnum.adStateOpen Then rstDados.Close()
 
     End Function
 
@@ -268,8 +268,7 @@ Partial Public Class classPrincipal
         classMySQL.Consultar("SELECT CONVERT(CURRENT_TIMESTAMP USING latin1) AS data_hora_atual;", rst, True, True)
 
         With rst
-            ' A State of 1 means the recordset is open.
-            If .State = 1 Then
+            If .State = ADODB.ObjectStateEnum.adStateOpen Then
                 If .RecordCount > 0 Then
                     dataHoraAtual = IIf(IsDBNull(.Fields("data_hora_atual").Value), Now(), .Fields("data_hora_atual").Value)
                 End If
@@ -378,7 +377,7 @@ Partial Public Class classPrincipal
         'NESSE CASO SE FOR RECLAMANTE FORMAMOS A PARTE DA SELEÇÃO COM ELE
         If classMySQL.Consultar(sql, rst, True, True) Then
             With rst
-                If .State = 1 Then
+                If .State = ADODB.ObjectStateEnum.adStateOpen Then
                     If .RecordCount > 0 Then
                         pEmail = IIf(IsDBNull(.Fields("email").Value), "", .Fields("email").Value).ToString.Trim
                         pFone = IIf(IsDBNull(.Fields("telefone").Value), "", .Fields("telefone").Value).ToString.Trim

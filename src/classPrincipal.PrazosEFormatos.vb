@@ -32,7 +32,7 @@ Partial Public Class classPrincipal
 
         If Modulos.classMySQL.Consultar(strSQL, rs, True, True) Then
             With rs
-                If .State = 1 Then
+                If .State = ADODB.ObjectStateEnum.adStateOpen Then
                     If .RecordCount = 1 Then
                         If IsDBNull(rs.Fields("data_conclusao").Value) Then
                             Return Nothing
@@ -220,7 +220,7 @@ Partial Public Class classPrincipal
         Do Until d > pDataFinal
             intDias = intDias + 1
             ' VerificaFeriado queries the database once per day in the range.
-            If Weekday(d, vbSunday) = 7 Or Weekday(d, vbSunday) = 1 Or classPrincipal.VerificaFeriado(d) Then
+            If Weekday(d, vbSunday) = vbSaturday Or Weekday(d, vbSunday) = vbSunday Or classPrincipal.VerificaFeriado(d) Then
                 dblFeriadoFdSemana = dblFeriadoFdSemana + 1
             End If
             d = d.AddDays(1)
@@ -237,7 +237,7 @@ Partial Public Class classPrincipal
         ' holiday.
         classMySQL.Consultar("SELECT * FROM `feriados` WHERE `data` = '" & Format(adteVcto, "yyyy-MM-dd") & "' ", rs, True, True)
         With rs
-            If .State = 1 Then
+            If .State = ADODB.ObjectStateEnum.adStateOpen Then
                 VerificaFeriado = .RecordCount > 0
                 .Close()
             End If
@@ -252,11 +252,11 @@ Partial Public Class classPrincipal
 
         classMySQL.Consultar("SELECT * FROM `feriados` WHERE `data` >= '" & Format(adteVcto, "yyyy-MM-dd") & "' ", rs, True, True)
         ' As in VerificaFeriado, a failed query leaves the recordset closed and gives no dates.
-        While rs.State = 1 AndAlso rs.EOF = False
+        While rs.State = ADODB.ObjectStateEnum.adStateOpen AndAlso rs.EOF = False
             DataArray.Add(CDate(rs.Fields("data").Value))
             rs.MoveNext()
         End While
-        If rs.State = 1 Then rs.Close()
+        If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
         Return DataArray.ToArray
     End Function
 
@@ -285,12 +285,11 @@ Partial Public Class classPrincipal
         Do Until DateSerial(dtmDataAtual.Year, dtmDataAtual.Month, dtmDataAtual.Day) > DateSerial(pDataConclusao.Year, pDataConclusao.Month, pDataConclusao.Day)
             Select Case pTipoCalculo
                 Case "DU"
-                    ' Weekday without a first-day argument counts from Sunday, so 1 is Sunday and
-                    ' 7 is Saturday. Despite its name, lngDiasUteis counts the skipped days:
-                    ' weekends and weekday holidays.
+                    ' Weekday without a first-day argument counts from Sunday. Despite its name,
+                    ' lngDiasUteis counts the skipped days: weekends and weekday holidays.
                     Select Case Weekday(dtmDataAtual)
 
-                        Case 1
+                        Case vbSunday
                             ' A Sunday is recorded only when it equals pDataConclusao exactly,
                             ' time of day included. dtmDataAtual carries the request's time of
                             ' day.
@@ -308,7 +307,7 @@ Partial Public Class classPrincipal
                             End If
                             lngDiasUteis += 1
 
-                        Case 2, 3, 4, 5, 6
+                        Case vbMonday, vbTuesday, vbWednesday, vbThursday, vbFriday
                             If VerificaFeriado(dtmDataAtual) = False Then
                                 If DiasPrazos Is Nothing Then
                                     ReDim DiasPrazos(0)
@@ -321,7 +320,7 @@ Partial Public Class classPrincipal
                                 lngDiasUteis += 1
                             End If
 
-                        Case 7
+                        Case vbSaturday
                             ' A Saturday is recorded only when the day after it equals
                             ' pDataConclusao exactly.
                             If dtmDataAtual.AddDays(1) = pDataConclusao Then
@@ -450,7 +449,7 @@ Partial Public Class classPrincipal
 
             If Modulos.classMySQL.Consultar(strSQL, rs, True, True) Then
                 With rs
-                    If .State = 1 Then
+                    If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If .RecordCount > 0 Then
                             lngMatriculaAtual = IIf(IsDBNull(.Fields("nova_matricula").Value), 1, .Fields("nova_matricula").Value)
                         End If
@@ -595,7 +594,7 @@ Partial Public Class classPrincipal
 
             If classMySQL.Consultar(strSQL, rs, True, True) Then
                 With rs
-                    If .State = 1 Then
+                    If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         blnRetorno = .RecordCount > 0
                         .Close()
                     End If
@@ -617,7 +616,7 @@ Partial Public Class classPrincipal
         Try
             If Modulos.classMySQL.Consultar(str_strsql, rs_rs, True, True) Then
                 With rs_rs
-                    If .State = 1 Then
+                    If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If .RecordCount > 0 Then
                             bln_DataBaseExiste = True
                         End If

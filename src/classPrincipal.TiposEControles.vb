@@ -87,7 +87,7 @@ Partial Public Class classPrincipal
                 vlog_Em_Uso = True
             Else
                 With rst
-                    If .State = 1 Then
+                    If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If .RecordCount > 0 Then
                             Do While Not .EOF
                                 vstr_Tabela = IIf(IsDBNull(.Fields("TABLE_NAME").Value), "", .Fields("TABLE_NAME").Value)

@@ -111,7 +111,7 @@ Partial Public Class classPrincipal
 
             If classMySQL.Consultar(sql, rstConfig, True, True) Then
                 With rstConfig
-                    If .State = 1 Then
+                    If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If .RecordCount > 0 Then
                             Dim tipo As String = IIf(IsDBNull(.Fields("tipo").Value), "string", .Fields("tipo").Value).ToString.ToLower
                             Select Case tipo
@@ -156,7 +156,7 @@ Partial Public Class classPrincipal
             sql = "SELECT COUNT(*) `qtde` FROM `" & Schema_Name.Replace("`", "") & "`.`" & Table_Name_Config.Replace("`", "") & "` WHERE `nome` = '" & EscaparSql(Parameter) & "' "
             If classMySQL.Consultar(sql, rstConfig, True, True) Then
                 With rstConfig
-                    If .State = 1 Then
+                    If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If .RecordCount > 0 Then
                             qtd_config = CDbl(IIf(IsDBNull(.Fields("qtde").Value), 0, .Fields("qtde").Value))
                             If qtd_config = 0 Then ' se não existir o parametro cria
@@ -197,7 +197,7 @@ Partial Public Class classPrincipal
 
             If classMySQL.Consultar(sql, rstConfig, True, True) Then
                 With rstConfig
-                    If .State = 1 Then
+                    If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If .RecordCount > 0 Then
                             valor = IIf(IsDBNull(.Fields("valor").Value), "", .Fields("valor").Value)
                         End If
@@ -459,7 +459,7 @@ Partial Public Class classPrincipal
                 .Close()
             End With
         Catch ex As Exception
-            If reg_connection.State = 1 Then reg_connection.Close()
+            If reg_connection.State = ADODB.ObjectStateEnum.adStateOpen Then reg_connection.Close()
         End Try
     End Sub
     Public Shared Sub GravaErroGeral(ByVal pDescricao As String)
