@@ -17,7 +17,7 @@ Public Class ClassDataGridView
     Private Shared istr_Nome_Amigavel_Colunas(,) As String = Nothing  'Nome das Colunas como devem ser chamadas no DataGridView
     Private Shared istr_Nome_Colunas_Tabela() As String = Nothing       'Nome das Colunas da tabela para request
     Private Shared istr_Criterio As String = ""                       'Criterio para Filtrar Dados 
-    Private Shared istr_Ordernacao As String = ""                      'Ordernacao e Cada Coluna da Consulta
+    Private Shared istr_Ordenacao As String = ""                      'Ordernacao e Cada Coluna da Consulta
 
     ''' <summary>
     ''' Row f of pstr_Nome_Amigavel_Colunas matches pstr_Nome_Colunas_Tabela(f). It holds the header
@@ -41,7 +41,7 @@ Public Class ClassDataGridView
         istr_Nome_Colunas_Tabela = pstr_Nome_Colunas_Tabela
         istr_Nome_Tabela = pstrNome_Tabela
         istr_Criterio = pstrCriterio
-        istr_Ordernacao = pstrOrdenacao
+        istr_Ordenacao = pstrOrdenacao
 
         idts_Dados.Tables.Clear()       'limpando as tabelas 
         Inicializa_DataGridView()
@@ -53,7 +53,7 @@ Public Class ClassDataGridView
         Dim strNome_Coluna As String = ""
         Dim strNome_Colunas_Consulta As String = ""
         Dim strSQLView As String = ""
-        Dim mycTipoSqlSrv As String = ""
+        Dim strTipoColuna As String = ""
         Dim mysqlRs_Dados As New ADODB.Recordset
         Dim f As Integer = 0
 
@@ -81,8 +81,8 @@ Public Class ClassDataGridView
                         strNome_Colunas_Consulta = strNome_Colunas_Consulta & IIf(strNome_Colunas_Consulta.Trim <> "", ",", "") & "`" & strNome_Coluna.Replace("`", "").Trim & "`"
                         ' The declared type comes from the schema's column catalogue. Quotes and
                         ' backslashes are escaped because these values go inside string literals.
-                        mycTipoSqlSrv = GetValorCampoTabela("DATA_TYPE", mySqlDataBaseEsquema & "." & mySqlDataBaseColunas, "TABLE_SCHEMA = '" & istr_Data_Base.Replace("`", "").Replace("\", "\\").Replace("'", "\'") & "' AND TABLE_NAME = '" & istr_Nome_Tabela.Replace("\", "\\").Replace("'", "\'") & "' AND COLUMN_NAME = '" & strNome_Coluna.Replace("\", "\\").Replace("'", "\'") & "'", "varchar", True, "")
-                        Select Case mycTipoSqlSrv.ToString.ToLower
+                        strTipoColuna = GetValorCampoTabela("DATA_TYPE", mySqlDataBaseEsquema & "." & mySqlDataBaseColunas, "TABLE_SCHEMA = '" & istr_Data_Base.Replace("`", "").Replace("\", "\\").Replace("'", "\'") & "' AND TABLE_NAME = '" & istr_Nome_Tabela.Replace("\", "\\").Replace("'", "\'") & "' AND COLUMN_NAME = '" & strNome_Coluna.Replace("\", "\\").Replace("'", "\'") & "'", "varchar", True, "")
+                        Select Case strTipoColuna.ToString.ToLower
                             Case "char", "varchar", "text", "longtext",
                                   "mediumtext", "enum", "set", "varbinary"
 
@@ -141,7 +141,7 @@ Public Class ClassDataGridView
         strSQLView = "SELECT " & strNome_Colunas_Consulta & " " & _
                              "FROM `" & istr_Data_Base.Replace("`", "") & "`.`" & istr_Nome_Tabela.Replace("`", "") & "`" & _
                              IIf(istr_Criterio.Trim <> "", "WHERE " & istr_Criterio.Trim, "") & _
-                             IIf(istr_Ordernacao.Trim <> "", " ORDER BY " & istr_Ordernacao.Trim, "")
+                             IIf(istr_Ordenacao.Trim <> "", " ORDER BY " & istr_Ordenacao.Trim, "")
 
         If Consultar(strSQLView, mysqlRs_Dados, True, True) Then
             With mysqlRs_Dados

@@ -200,7 +200,7 @@ FimTudo:
     Public Function verificaLote(periodoFat As Date, periodoArrecInicial As DateTime, periodoArrecFinal As DateTime, faturamento As Boolean, lancto As Boolean) As Boolean
         Dim SQL As String = ""
         Dim Consulta As New ADODB.Recordset
-        Dim periodosFichados As String = ""
+        Dim periodosFechados As String = ""
 
         SQL = "SELECT * "
         SQL &= "FROM `" & classPrincipal.GetConfig("integracao.bd.contab", Nothing, "", "") & "`.`ctb_lote` "
@@ -220,7 +220,7 @@ FimTudo:
         If Consulta.RecordCount > 0 Then
             Do While Not Consulta.EOF
                 If Consulta.Fields("aberto_fechado").Value = "F" Then
-                    periodosFichados &= " - " & Consulta.Fields("periodo").Value & vbCrLf
+                    periodosFechados &= " - " & Consulta.Fields("periodo").Value & vbCrLf
                 End If
                 Consulta.MoveNext()
             Loop
@@ -231,12 +231,12 @@ FimTudo:
         End If
         Consulta.Close()
 
-        If periodosFichados <> "" Then
+        If periodosFechados <> "" Then
             If faturamento Then
                 ' Lancto only chooses the verb in the message, export or reverse.
-                MsgBox("O período que você está tentando " & IIf(lancto, "exportar", "estornar") & " já foi finalizado!" & vbCrLf & vbCrLf & "Período finalizado:" & vbCrLf & periodosFichados, MsgBoxStyle.Critical)
+                MsgBox("O período que você está tentando " & IIf(lancto, "exportar", "estornar") & " já foi finalizado!" & vbCrLf & vbCrLf & "Período finalizado:" & vbCrLf & periodosFechados, MsgBoxStyle.Critical)
             Else
-                MsgBox("Um ou mais períodos que você está tentando " & IIf(lancto, "exportar", "estornar") & " já foram finalizados!" & vbCrLf & vbCrLf & "Períodos finalizados:" & vbCrLf & periodosFichados, MsgBoxStyle.Critical)
+                MsgBox("Um ou mais períodos que você está tentando " & IIf(lancto, "exportar", "estornar") & " já foram finalizados!" & vbCrLf & vbCrLf & "Períodos finalizados:" & vbCrLf & periodosFechados, MsgBoxStyle.Critical)
             End If
             verificaLote = False
         Else

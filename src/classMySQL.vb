@@ -286,13 +286,13 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
                             For Each f As ADODB.Field In Recordset.Fields
                                 lstRsCol.Add(f.Name)
                             Next
-                            Dim cte = lstRsCol.Except(ordemColunas)
+                            Dim colunasRestantes = lstRsCol.Except(ordemColunas)
 
                             ' AddRange changes the caller's list in place. Fields the query
                             ' returns but the list omits are appended after the listed ones, in
                             ' query order. Example: fields (id, nome, valor) with list (valor)
                             ' become (valor, id, nome), and the caller's list now holds all three.
-                            ordemColunas.AddRange(cte)
+                            ordemColunas.AddRange(colunasRestantes)
                         End If
 
                         For Each col As String In ordemColunas

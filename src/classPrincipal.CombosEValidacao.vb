@@ -105,18 +105,18 @@ Partial Public Class classPrincipal
         lstrSQL += "ORDER BY `id` "
 
         If classMySQL.Consultar(lstrSQL, adoRs, True, True) Then
-            Dim mlstClasses As New List(Of String)
+            Dim lstClasses As New List(Of String)
 
             If adoRs.RecordCount > 0 Then
                 While Not adoRs.EOF
-                    mlstClasses.Add(adoRs.Fields("id").Value.ToString + " - " + adoRs.Fields("descricao").Value.ToString)
+                    lstClasses.Add(adoRs.Fields("id").Value.ToString + " - " + adoRs.Fields("descricao").Value.ToString)
                     adoRs.MoveNext()
                 End While
             End If
             adoRs.Close()
 
             ' Returns an empty list when there are no rows, and Nothing only when the query fails.
-            Return mlstClasses
+            Return lstClasses
         Else
             Return Nothing
         End If
@@ -328,7 +328,7 @@ Partial Public Class classPrincipal
         Dim lintDigito1 As Integer
         Dim lintDigito2 As Integer
         Dim lintIndice As Integer
-        Dim lintConttador As Integer
+        Dim lintContador As Integer
         Dim lintPeso As Integer
         Dim blnEncontrouDiferenca As Boolean
 
@@ -348,8 +348,8 @@ Partial Public Class classPrincipal
                     ' digit and grow leftwards. This gives weights 2 to 10 for the 10th digit and
                     ' 2 to 11 for the 11th. Example: a sum of 162 gives 162 mod 11 = 8, so the
                     ' digit is 11 - 8 = 3.
-                    For lintConttador = lintIndice To 1 Step -1
-                        lintSomatoria = lintSomatoria + Val(Mid(argValor, lintConttador, 1)) * lintPeso
+                    For lintContador = lintIndice To 1 Step -1
+                        lintSomatoria = lintSomatoria + Val(Mid(argValor, lintContador, 1)) * lintPeso
                         lintPeso = lintPeso + 1
                     Next
 
@@ -376,31 +376,31 @@ Partial Public Class classPrincipal
         ElseIf Len(Trim(argValor)) = 14 Then
             If UCase(Trim(astrTipoPessoa)) = "J" Or Len(Trim(astrTipoPessoa)) = 0 Then
                 ' cnpj
-                lintConttador = 5
+                lintContador = 5
                 ' CNPJ check digits: the first pass starts at weight 5 over 12 digits
                 ' (5,4,3,2,9,8,...,2). The second starts at 6 over 13 digits. The weight wraps
                 ' from 2 back to 9.
                 Do
                     lintSomatoria = 0
-                    lintPeso = lintConttador
+                    lintPeso = lintContador
 
-                    For i As Integer = 1 To lintConttador + 7 Step 1
+                    For i As Integer = 1 To lintContador + 7 Step 1
                         lintSomatoria = lintSomatoria + (Val(Mid$(argValor, i, 1)) * lintPeso)
                         lintPeso = IIf(lintPeso > 2, lintPeso - 1, 9)
                     Next i
 
                     lintSomatoria = lintSomatoria Mod 11
 
-                    If lintConttador = 5 Then _
+                    If lintContador = 5 Then _
                         lintDigito1 = _
                           IIf(lintSomatoria > 1, 11 - lintSomatoria, 0)
 
-                    If lintConttador = 6 Then _
+                    If lintContador = 6 Then _
                        lintDigito2 = _
                           IIf(lintSomatoria > 1, 11 - lintSomatoria, 0)
 
-                    lintConttador = lintConttador + 1
-                Loop While lintConttador <= 6
+                    lintContador = lintContador + 1
+                Loop While lintContador <= 6
 
                 ' Valid only when both computed digits match positions 13 and 14.
                 If lintDigito1 = Val(Mid$(argValor, 13, 1)) And

@@ -281,13 +281,13 @@ Partial Public Class classPrincipal
     Public Shared Function RegKeyExists(ByVal i_RegKey As String) As Boolean
 
         On Error GoTo RKXErr
-        Dim o_Obj
-        o_Obj = CreateObject("WScript.Shell")
+        Dim objShell
+        objShell = CreateObject("WScript.Shell")
         ' With no trailing backslash, RegRead treats the last path segment as a value name, not a
         ' key. Under "ODBC Drivers" each installed driver is listed as a value, so this tests
         ' whether that driver is installed. Any error, including CreateObject failing, sends
         ' control to RKXErr and gives False.
-        o_Obj.RegRead(i_RegKey)
+        objShell.RegRead(i_RegKey)
 
         Return True
 
@@ -321,7 +321,7 @@ RKXErr:
 
 
         Dim OraKey As RegistryKey
-        Dim Val_Renamed As String = ""
+        Dim strDriver As String = ""
         Dim sName() As String
         Dim s As String
         Dim i As Integer
@@ -337,7 +337,7 @@ RKXErr:
                 ' Only the first exact name match is kept.
                 If Not Found Then
                     If s = "Microsoft ODBC for Oracle" Then
-                        Val_Renamed = sName(i).ToString
+                        strDriver = sName(i).ToString
                         Found = True
                     End If
                 End If
@@ -347,13 +347,13 @@ RKXErr:
         ' Não tem nada, tenta com o OLEDB
         If Not Found Then
             OraKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Classes\OraOLEDB.Oracle\CLSID", Microsoft.Win32.RegistryKeyPermissionCheck.Default, System.Security.AccessControl.RegistryRights.QueryValues)
-            Val_Renamed = CStr(My.Computer.Registry.GetValue(OraKey.ToString, "", "{3F63C36E-51A3-11D2-BB7D-00C04FA30080}"))
-            OraKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Classes\CLSID\" & Val_Renamed & "\InprocServer32", Microsoft.Win32.RegistryKeyPermissionCheck.Default, System.Security.AccessControl.RegistryRights.QueryValues)
+            strDriver = CStr(My.Computer.Registry.GetValue(OraKey.ToString, "", "{3F63C36E-51A3-11D2-BB7D-00C04FA30080}"))
+            OraKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Classes\CLSID\" & strDriver & "\InprocServer32", Microsoft.Win32.RegistryKeyPermissionCheck.Default, System.Security.AccessControl.RegistryRights.QueryValues)
             ' Whenever the ODBC driver is not chosen, the OLE DB provider name is returned.
-            Val_Renamed = "OraOLEDB.Oracle"
+            strDriver = "OraOLEDB.Oracle"
         End If
 
-        Return Val_Renamed
+        Return strDriver
 
     End Function
     Public Shared Function GetOracleHome() As String
@@ -525,8 +525,8 @@ RKXErr:
             If IsDBNull(.Fields(Field_Image).Value) = False Then
                 Dim Foto() As Byte = .Fields(Field_Image).Value
                 ' As in GetImageFromBLOB, the stream stays open for the whole life of the Image.
-                Dim MemoryStramFoto As New IO.MemoryStream(Foto)
-                ToolStripButton_Owner.Image = Image.FromStream(MemoryStramFoto)
+                Dim MemoryStreamFoto As New IO.MemoryStream(Foto)
+                ToolStripButton_Owner.Image = Image.FromStream(MemoryStreamFoto)
                 Foto = Nothing
             Else
                 ToolStripButton_Owner.Image = Nothing
@@ -541,8 +541,8 @@ RKXErr:
             If IsDBNull(.Fields(Field_Image).Value) = False Then
                 Dim Foto() As Byte = .Fields(Field_Image).Value
                 ' As in GetImageFromBLOB, the stream stays open for the whole life of the Image.
-                Dim MemoryStramFoto As New IO.MemoryStream(Foto)
-                PictureBox_Owner.Image = Image.FromStream(MemoryStramFoto)
+                Dim MemoryStreamFoto As New IO.MemoryStream(Foto)
+                PictureBox_Owner.Image = Image.FromStream(MemoryStreamFoto)
                 Foto = Nothing
             Else
                 PictureBox_Owner.Image = Nothing

@@ -54,12 +54,12 @@ Partial Public Class classPrincipal
     ''' <remarks>Boolean.</remarks>
     Public Shared Function VerificaSeExisteColuna(ByVal pSchema_Name As String, ByVal pTable_Name As String, ByVal pColumn_Name As String) As Boolean
         Dim blnExisteColuna As Boolean = False
-        Dim strSQLColunaSTMP As String
-        strSQLColunaSTMP = "SELECT * FROM " + classMySQL.mySqlDataBaseEsquema + "." + classMySQL.mySqlDataBaseColunas + " WHERE " + _
+        Dim strSQLColuna As String
+        strSQLColuna = "SELECT * FROM " + classMySQL.mySqlDataBaseEsquema + "." + classMySQL.mySqlDataBaseColunas + " WHERE " + _
                             "TABLE_SCHEMA = '" + EscaparTexto(pSchema_Name.Replace("`", "")) + "' AND TABLE_NAME ='" + EscaparTexto(pTable_Name.Replace("`", "")) + "' AND COLUMN_NAME = '" + EscaparTexto(pColumn_Name.Replace("`", "")) + "'"
         Dim rsTabela As New ADODB.Recordset
         Try
-            If classMySQL.Consultar(strSQLColunaSTMP, rsTabela, True, True) Then
+            If classMySQL.Consultar(strSQLColuna, rsTabela, True, True) Then
                 With rsTabela
                     If (.State = ADODB.ObjectStateEnum.adStateOpen) Then
                         If .RecordCount > 0 Then
@@ -296,24 +296,24 @@ Partial Public Class classPrincipal
     ''' <param name="table_name">Tabela do banco de dados.</param>
     ''' <returns>Vetor de Colunas</returns>
     Public Shared Function GetUniqueKeysTable(ByVal table_name As String) As String()
-        Dim main_primary_keys_table() As String = Nothing
+        Dim main_unique_keys_table() As String = Nothing
         Dim strSQLUniqueKeys As String = "SELECT `COLUMN_NAME`" + _
         " FROM " + classMySQL.mySqlDataBaseEsquema + "." + classMySQL.mySqlDataBaseColunas + _
         " WHERE `TABLE_SCHEMA` = '" + EscaparTexto(mySqlDataBase) + "'" + _
         "    AND `TABLE_NAME` = '" + EscaparTexto(table_name.Replace("`", "")) + "'" + _
         "    AND `COLUMN_KEY` = 'UNI'"
         Dim i As Int32 = 0
-        Dim rsPrimaryKeys As New ADODB.Recordset
+        Dim rsUniqueKeys As New ADODB.Recordset
         Try
-            If classMySQL.Consultar(strSQLUniqueKeys, rsPrimaryKeys, True, True) Then
-                With rsPrimaryKeys
+            If classMySQL.Consultar(strSQLUniqueKeys, rsUniqueKeys, True, True) Then
+                With rsUniqueKeys
                     If (.State = ADODB.ObjectStateEnum.adStateOpen) Then
                         'Verifica os resgistro existentes
                         If .RecordCount > 0 Then
                             'Definindo o tamanho do vetor de retorno
-                            ReDim main_primary_keys_table(.RecordCount - 1)
+                            ReDim main_unique_keys_table(.RecordCount - 1)
                             While Not .EOF
-                                main_primary_keys_table(i) = IIf(IsDBNull(.Fields("COLUMN_NAME").Value), "", .Fields("COLUMN_NAME").Value)
+                                main_unique_keys_table(i) = IIf(IsDBNull(.Fields("COLUMN_NAME").Value), "", .Fields("COLUMN_NAME").Value)
                                 i += 1
                                 .MoveNext()
                             End While
@@ -322,11 +322,11 @@ Partial Public Class classPrincipal
                     End If
                 End With
             End If
-            Return main_primary_keys_table
+            Return main_unique_keys_table
         Catch ex As Exception
             Return Nothing
         Finally
-            rsPrimaryKeys = Nothing
+            rsUniqueKeys = Nothing
         End Try
     End Function
 

@@ -208,7 +208,7 @@ Partial Public Class classPrincipal
     ''' are weekend days, giving 5. An end on or before the start gives 0.
     ''' </summary>
     Public Shared Function RetornaPrazoReal(ByVal pDataInicial As Date, ByVal pDataFinal As Date) As Double
-        Dim intDias As Double = 0
+        Dim dblDias As Double = 0
         Dim dblFeriadoFdSemana As Double = 0
         Dim d As Date
 
@@ -218,7 +218,7 @@ Partial Public Class classPrincipal
         d = pDataInicial.AddDays(1)
 
         Do Until d > pDataFinal
-            intDias = intDias + 1
+            dblDias = dblDias + 1
             ' VerificaFeriado queries the database once per day in the range.
             If Weekday(d, vbSunday) = vbSaturday Or Weekday(d, vbSunday) = vbSunday Or classPrincipal.VerificaFeriado(d) Then
                 dblFeriadoFdSemana = dblFeriadoFdSemana + 1
@@ -226,7 +226,7 @@ Partial Public Class classPrincipal
             d = d.AddDays(1)
         Loop
 
-        Return intDias + dblFeriadoFdSemana
+        Return dblDias + dblFeriadoFdSemana
     End Function
 
     Public Shared Function VerificaFeriado(ByVal adteVcto As Date) As Boolean
@@ -269,7 +269,7 @@ Partial Public Class classPrincipal
         Dim dblDiasPrazo As Double = 0
         Dim dblHorasIniciais As Double = 0
         Dim dblHorasFinais As Double = 0
-        Dim lngDiasUteis As Long = 0
+        Dim lngDiasNaoUteis As Long = 0
         Dim dblDiasInteiros As Double
         Dim dtmDataAtual As Date
         Dim DiasPrazos() As Date = Nothing
@@ -285,8 +285,8 @@ Partial Public Class classPrincipal
         Do Until DateSerial(dtmDataAtual.Year, dtmDataAtual.Month, dtmDataAtual.Day) > DateSerial(pDataConclusao.Year, pDataConclusao.Month, pDataConclusao.Day)
             Select Case pTipoCalculo
                 Case "DU"
-                    ' Weekday without a first-day argument counts from Sunday. Despite its name,
-                    ' lngDiasUteis counts the skipped days: weekends and weekday holidays.
+                    ' Weekday without a first-day argument counts from Sunday. lngDiasNaoUteis
+                    ' counts the skipped days: weekends and weekday holidays.
                     Select Case Weekday(dtmDataAtual)
 
                         Case vbSunday
@@ -305,7 +305,7 @@ Partial Public Class classPrincipal
                                     DiasPrazos(DiasPrazos.Length - 1) = DateSerial(dtmDataAtual.Year, dtmDataAtual.Month, dtmDataAtual.Day)
                                 End If
                             End If
-                            lngDiasUteis += 1
+                            lngDiasNaoUteis += 1
 
                         Case vbMonday, vbTuesday, vbWednesday, vbThursday, vbFriday
                             If VerificaFeriado(dtmDataAtual) = False Then
@@ -317,7 +317,7 @@ Partial Public Class classPrincipal
                                     DiasPrazos(DiasPrazos.Length - 1) = DateSerial(dtmDataAtual.Year, dtmDataAtual.Month, dtmDataAtual.Day)
                                 End If
                             Else
-                                lngDiasUteis += 1
+                                lngDiasNaoUteis += 1
                             End If
 
                         Case vbSaturday
@@ -332,7 +332,7 @@ Partial Public Class classPrincipal
                                     DiasPrazos(DiasPrazos.Length - 1) = DateSerial(dtmDataAtual.Year, dtmDataAtual.Month, dtmDataAtual.Day)
                                 End If
                             End If
-                            lngDiasUteis += 1
+                            lngDiasNaoUteis += 1
 
                     End Select
                 Case "DC"
@@ -369,8 +369,8 @@ Partial Public Class classPrincipal
             Case 1
                 dblDiasInteiros = Math.Round(DateDiff(DateInterval.Minute, New DateTime(pDataSolicitacao.Year, pDataSolicitacao.Month, pDataSolicitacao.Day, pDataSolicitacao.Hour, pDataSolicitacao.Minute, pDataSolicitacao.Second), New DateTime(pDataConclusao.Year, pDataConclusao.Month, pDataConclusao.Day, pDataConclusao.Hour, pDataConclusao.Minute, pDataConclusao.Second)) / 60 / 24, 4)
                 If pTipoCalculo = "DU" Then
-                    If dblDiasInteiros > lngDiasUteis Then
-                        dblDiasInteiros -= lngDiasUteis
+                    If dblDiasInteiros > lngDiasNaoUteis Then
+                        dblDiasInteiros -= lngDiasNaoUteis
                     Else
                         dblDiasInteiros = 1
                     End If
@@ -432,7 +432,7 @@ Partial Public Class classPrincipal
     End Function
 
     Public Shared Function GetMatricula() As Integer
-        Dim lngMatriculaAtual As Double = 1
+        Dim dblNovaMatricula As Double = 1
         Dim strSQL As String = ""
         Dim rs As New ADODB.Recordset
         Try
@@ -451,14 +451,14 @@ Partial Public Class classPrincipal
                 With rs
                     If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If .RecordCount > 0 Then
-                            lngMatriculaAtual = IIf(IsDBNull(.Fields("nova_matricula").Value), 1, .Fields("nova_matricula").Value)
+                            dblNovaMatricula = IIf(IsDBNull(.Fields("nova_matricula").Value), 1, .Fields("nova_matricula").Value)
                         End If
                         .Close()
                     End If
                 End With
             End If
 
-            Return lngMatriculaAtual
+            Return dblNovaMatricula
         Catch ex As Exception
             Return 1
         Finally
@@ -611,11 +611,11 @@ Partial Public Class classPrincipal
 
     Public Shared Function VerificaSeExisteDabaBase(ByVal astr_DataBase As String) As Boolean
         Dim bln_DataBaseExiste As Boolean = False
-        Dim str_strsql As String = "SELECT DISTINCT schema_name FROM information_schema.schemata WHERE schema_name = '" & EscaparSQL(astr_DataBase) & "'"
-        Dim rs_rs As New ADODB.Recordset
+        Dim strSQL As String = "SELECT DISTINCT schema_name FROM information_schema.schemata WHERE schema_name = '" & EscaparSQL(astr_DataBase) & "'"
+        Dim rs As New ADODB.Recordset
         Try
-            If Modulos.classMySQL.Consultar(str_strsql, rs_rs, True, True) Then
-                With rs_rs
+            If Modulos.classMySQL.Consultar(strSQL, rs, True, True) Then
+                With rs
                     If .State = ADODB.ObjectStateEnum.adStateOpen Then
                         If .RecordCount > 0 Then
                             bln_DataBaseExiste = True
@@ -628,7 +628,7 @@ Partial Public Class classPrincipal
         Catch ex As Exception
             Return False
         Finally
-            rs_rs = Nothing
+            rs = Nothing
         End Try
     End Function
 

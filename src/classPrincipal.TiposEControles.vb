@@ -119,7 +119,7 @@ Partial Public Class classPrincipal
     Public Shared Function Clear_Charecter_Accented(ByVal [Value] As String) As String
         Try
             Return Regex.Replace([Value], "[^\w\.@\-\\%]", "")
-        Catch generatedExceptionName As Exception
+        Catch ex As Exception
             ' Regex.Replace throws on a Nothing input, which ends up here as an empty string.
             Return String.Empty
         End Try

@@ -48,7 +48,7 @@ Partial Public Class classPrincipal
     ''' <returns>Retorna um valor booleano.</returns>
     Public Overloads Shared Function validaCnpj(ByVal cnpj As String) As Boolean
 
-        Dim verifador As Boolean = False
+        Dim valido As Boolean = False
 
         'Remove alguns caracteres especiais.
         cnpj = Replace(Replace(Replace(cnpj, ".", ""), "/", ""), "-", "")
@@ -74,10 +74,10 @@ Partial Public Class classPrincipal
                 t = t + 1
             Loop While t <= 6
 
-            If dig_1 = Val(Mid(cnpj, 13, 1)) And dig_2 = Val(Mid(cnpj, 14, 1)) Then verifador = True
+            If dig_1 = Val(Mid(cnpj, 13, 1)) And dig_2 = Val(Mid(cnpj, 14, 1)) Then valido = True
         End If
 
-        Return verifador
+        Return valido
     End Function
 
     ''' <summary>
@@ -89,15 +89,15 @@ Partial Public Class classPrincipal
     Public Shared Function GetUltimoDiaMes(ByVal mes As Integer, ByVal ano As Integer) As Integer
 
         'Soma 1 ao mês e pega o primeiro dia do próx. mês.
-        Dim intData As Date = DateSerial(ano, mes + 1, 1)
+        Dim primeiroDiaProximoMes As Date = DateSerial(ano, mes + 1, 1)
 
         'Então monte um dia em um mês.
-        Dim ultimoDIa As Date = DateSerial(Year(intData), _
-                                           Month(intData), _
-                                           DateAndTime.Day(intData) - 1)
+        Dim ultimoDia As Date = DateSerial(Year(primeiroDiaProximoMes), _
+                                           Month(primeiroDiaProximoMes), _
+                                           DateAndTime.Day(primeiroDiaProximoMes) - 1)
 
         'Retorn apenas o dia do último dia do mês
-        Return DateAndTime.Day(ultimoDIa)
+        Return DateAndTime.Day(ultimoDia)
 
     End Function
 

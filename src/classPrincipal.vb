@@ -271,7 +271,7 @@ Partial Public Class classPrincipal
         Dim rstTemp As New ADODB.Recordset
         Dim rstRastreamento As New ADODB.Recordset
         Dim insert As String = ""
-        Dim edestacado As Boolean = False
+        Dim alterado As Boolean = False
 
         If tipo = "D" Then 'Verifica se é do tipo delete pra montar a string do INSERT com base não nova tabela temp
             'MONTAGEM DA QUERY COM BASE NA TABELA TEMP
@@ -296,11 +296,11 @@ Partial Public Class classPrincipal
                     Call classMySQL.Consultar(sql, rstTemp, True, True)
                     For contador As Integer = 0 To rstTemp.Fields.Count - 1 'Faz um loop pra pegar todos os campo da tabela e armazenar os valores antigos e novos comparando e armazenando na variável
                         If rstTemp.Fields(contador).Value.ToString <> rstRastreamento.Fields(contador).Value.ToString Then
-                            edestacado = True
+                            alterado = True
                             insert &= "`" & rstRastreamento.Fields(contador).Name & "` de: `" & rstTemp.Fields(contador).Value.ToString & "` para: `" & rstRastreamento.Fields(contador).Value.ToString & "`|"
                         End If
                     Next
-                    If edestacado = False Then
+                    If alterado = False Then
                         Exit Sub
                     End If
                 End If
@@ -310,17 +310,17 @@ Partial Public Class classPrincipal
         End If
 
 
-        Dim B_banco As String = ""
+        Dim nomeBanco As String = ""
         If InStr(tabela, ".") <> 0 Then
             For contador2 As Integer = 1 To tabela.Length
                 If Mid(tabela, contador2, 1) <> "." Then
-                    B_banco &= Mid(tabela, contador2, 1)
+                    nomeBanco &= Mid(tabela, contador2, 1)
                 Else
                     Exit For
                 End If
             Next
         Else
-            B_banco = banco
+            nomeBanco = banco
         End If
 
         sql = "INSERT INTO `nss`.`rastreamento` SET "
@@ -328,7 +328,7 @@ Partial Public Class classPrincipal
         sql = sql & "`login_usuario` = '" & EscaparSql(usuario.login) & "', "
         sql = sql & "`descricao` = ENCODE('" & EscaparSql(insert) & "','<ENCODE_KEY>'), "
         sql &= "`data_hora` = CURRENT_TIMESTAMP(),"
-        sql = sql & "`banco` = '" & B_banco & "',"
+        sql = sql & "`banco` = '" & nomeBanco & "',"
         sql = sql & "`tabela` = '" & tabela & "',"
         sql = sql & "`tipo` = '" & tipo & "',"
         sql = sql & "`nome_computador` = ENCODE('" & My.Computer.Name & "', '<ENCODE_KEY>'), "
@@ -370,11 +370,11 @@ Partial Public Class classPrincipal
         Call classMySQL.Executar(sql, True, True, 0)
     End Sub
     Public Shared Function GetMacAddress() As String
-        Dim i_dades() As NetworkInterface = NetworkInterface.GetAllNetworkInterfaces
+        Dim interfaces() As NetworkInterface = NetworkInterface.GetAllNetworkInterfaces
         Dim sMac As String = ""
-        For Each Dada As NetworkInterface In i_dades
-            If Dada.OperationalStatus = OperationalStatus.Up And Dada.GetPhysicalAddress.ToString <> "" Then
-                sMac &= "[" & FormatMacAddress(Dada.GetPhysicalAddress.ToString) & "] "
+        For Each placa As NetworkInterface In interfaces
+            If placa.OperationalStatus = OperationalStatus.Up And placa.GetPhysicalAddress.ToString <> "" Then
+                sMac &= "[" & FormatMacAddress(placa.GetPhysicalAddress.ToString) & "] "
             End If
         Next
         Return sMac
@@ -417,11 +417,11 @@ Partial Public Class classPrincipal
         Call classMySQL.Executar(sql, True, False, 0)
 
 
-        Dim reg_connection As ADODB.Connection
+        Dim conexaoSuporte As ADODB.Connection
         Dim reg_control As ADODB.Command
 
 
-        reg_connection = New ADODB.Connection
+        conexaoSuporte = New ADODB.Connection
         reg_control = New ADODB.Command
         sql = "`cod_usuario` = " & usuario.id & ", "
         sql = sql & "`login_usuario` = '" & EscaparSql(usuario.login) & "', "
@@ -449,7 +449,7 @@ Partial Public Class classPrincipal
         Dim rstSuporte As New ADODB.Recordset
         Call classMySQL.Consultar("SELECT (SELECT `valor` FROM `configuracoes` WHERE `nome` = 'suporte.usuario') AS `usuario`, (SELECT `valor` FROM `configuracoes` WHERE `nome` = 'suporte.senha') AS `senha`", rstSuporte, False, False)
         Try
-            With reg_connection
+            With conexaoSuporte
                 .Mode = ADODB.ConnectModeEnum.adModeReadWrite
                 .CursorLocation = ADODB.CursorLocationEnum.adUseServer
                 .ConnectionString = "Driver={MySQL ODBC 3.51 Driver};Server=errors.example;Port=3306;Database=suporte_timesheet;User=" & rstSuporte.Fields("usuario").Value & "; Password=" & rstSuporte.Fields("senha").Value & ";Option=3;"
@@ -459,7 +459,7 @@ Partial Public Class classPrincipal
                 .Close()
             End With
         Catch ex As Exception
-            If reg_connection.State = ADODB.ObjectStateEnum.adStateOpen Then reg_connection.Close()
+            If conexaoSuporte.State = ADODB.ObjectStateEnum.adStateOpen Then conexaoSuporte.Close()
         End Try
     End Sub
     Public Shared Sub GravaErroGeral(ByVal pDescricao As String)
