@@ -27,7 +27,6 @@ Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Impleme
         Dim listviewX As System.Windows.Forms.ListViewItem
         Dim listviewY As System.Windows.Forms.ListViewItem
         Dim compareResult As Integer
-        Dim retval As Integer
         listviewX = CType(x, System.Windows.Forms.ListViewItem)
         listviewY = CType(y, System.Windows.Forms.ListViewItem)
         ' The comparison is textual and case-insensitive under the current culture, so "10" sorts
@@ -35,8 +34,7 @@ Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Impleme
         compareResult = ObjectCompare.Compare(listviewX.SubItems(ColumnToSort).Text, listviewY.SubItems(ColumnToSort).Text)
         ' Calculate correct return value based on object comparison
         If OrderOfSort = SortOrder.Ascending Then
-            retval = compareResult
-            Return retval
+            Return compareResult
         ElseIf OrderOfSort = SortOrder.Descending Then
             ' Descending sort is selected, return negative result of compare()
             Return 0 - compareResult

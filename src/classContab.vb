@@ -21,7 +21,6 @@ Public Class classContab
         Dim SQL As String = ""
         Dim ctbLogLcto As New ADODB.Recordset
 
-        ctbLogLcto = New ADODB.Recordset
         ' Any mode other than BALANCETE is logged as LCTO.
         If modo <> "BALANCETE" Then modo = "LCTO"
 

@@ -84,13 +84,11 @@ Public Class classFatWin
             bolTabelaConfigNova = VerificaSeExisteTabela("configuracoes", strBD_FatWin)
 
             If Not bolTabelaConfigNova Then
-                strConsultaFW = ""
-                strConsultaFW = strConsultaFW + "SELECT * "
+                strConsultaFW = "SELECT * "
                 strConsultaFW = strConsultaFW + "  FROM " & strBD_FatWin & ".`config` "
                 strConsultaFW = strConsultaFW + " WHERE `nomepar` = '" & Replace(Replace(astrParametro, "\", "\\"), "'", "\'") & "';"
             Else
-                strConsultaFW = ""
-                strConsultaFW = strConsultaFW + "SELECT * "
+                strConsultaFW = "SELECT * "
                 strConsultaFW = strConsultaFW + "  FROM " & strBD_FatWin & ".`configuracoes` "
                 strConsultaFW = strConsultaFW + " WHERE `nome` = '" & Replace(Replace(astrParametro, "\", "\\"), "'", "\'") & "';"
             End If
@@ -111,7 +109,7 @@ Public Class classFatWin
                     End If
                 End With
             End If
-            Return strRetorno.ToString
+            Return strRetorno
         Catch ex As Exception
             Return strRetorno
         End Try

@@ -63,7 +63,7 @@ Public Class classMySQL
 
             dbConnection.ConnectionString =
                 connectionStringDriver &
-                ";Server=" + dbHostname + ";Port=" & dbPort & ";Database=" + dbDatabase + ";User=" & dbUsername & "; Password=" & dbPassword & ";Option=" & CType(2091, String) & ";"
+                ";Server=" + dbHostname + ";Port=" & dbPort & ";Database=" + dbDatabase + ";User=" & dbUsername & "; Password=" & dbPassword & ";Option=2091;"
 
             dbConnection.Open()
             ' Resetting the shared counter here gives a caller's own connect a fresh set of
@@ -250,13 +250,9 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
     Public Shared Sub FillDataGrid_Os_Ordem(ByVal strSql As String, ByRef dgv As DataGridView, ByRef ordemColunas As List(Of String))
         Dim Recordset As New Recordset
         Dim ds As DataSet
-        Dim dt As DataTable
-        Dim sbQuery As System.Text.StringBuilder
 
         Try
             ds = New DataSet("Pesquisa")
-            dt = New DataTable
-            sbQuery = New System.Text.StringBuilder
 
 
             'preenche a coleção Recordset com os registros da consulta SQL
@@ -642,13 +638,10 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
     ''' opens a new session, which does not carry the open transaction.
     ''' </summary>
     Public Shared Function StartTransaction() As Boolean
-        Dim pathString As String
-
         Try
-            pathString = "START TRANSACTION;"
             ' Executar reports its own errors and returns False rather than throwing, so this
             ' Catch sees only what escapes it.
-            If Not Executar(pathString) Then Return False
+            If Not Executar("START TRANSACTION;") Then Return False
 
         Catch ex As Exception
             Return False
@@ -658,11 +651,8 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
     End Function
 
     Public Shared Function Commit() As Boolean
-        Dim pathString As String
-
         Try
-            pathString = "COMMIT;"
-            If Not Executar(pathString) Then Return False
+            If Not Executar("COMMIT;") Then Return False
 
         Catch ex As Exception
             Return False
@@ -672,11 +662,8 @@ Public Shared Function FormatErrorMessage(ByVal pMessage As String) As String
     End Function
 
     Public Shared Function Rollback()
-        Dim pathString As String
-
         Try
-            pathString = "ROLLBACK;"
-            If Not Executar(pathString) Then Return False
+            If Not Executar("ROLLBACK;") Then Return False
 
         Catch ex As Exception
             Return False

@@ -25,8 +25,6 @@ Partial Public Class classPrincipal
         Dim lintContador As Integer = 0
         Dim lintContadorLinha As Long = 0
 
-        lintContadorLinha = 0
-
         For lintContador = 0 To ObjComboBox.Items.Count - 1
 
             ' Setting the counter to Count ends the loop at the first match. When no item matches,
@@ -52,11 +50,10 @@ Partial Public Class classPrincipal
                                                     Optional ablnSelectedFirstIndex As Boolean = True)
         Dim lstrSQL As String = ""
         Dim adoRs As New ADODB.Recordset
-        Dim imgPadrao As Image = Nothing
 
         ObjComboBox.Items.Clear()
 
-        lstrSQL = lstrSQL & "SELECT " & Sql_Coluna_Id & ", " & Sql_Coluna_Texto
+        lstrSQL = "SELECT " & Sql_Coluna_Id & ", " & Sql_Coluna_Texto
         ' Sql_Banco_Dados, when given, qualifies the table with that schema.
         lstrSQL &= "  FROM " & IIf(Sql_Banco_Dados Is Nothing, "", Sql_Banco_Dados & ".") & Sql_Tabela & " "
         If Sql_Condicao.Trim <> "" Then lstrSQL = lstrSQL & " WHERE " & Sql_Condicao & " "

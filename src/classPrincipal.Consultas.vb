@@ -100,19 +100,19 @@ Partial Public Class classPrincipal
                             ' This compares strings, so any remainder above "00" (such as "05")
                             ' adds "e ". An exact hundred drops the trailing space instead: "100"
                             ' gives "Cem" and "200" gives "Duzentos".
-                            Ext = IIf((Right(NumText, 2)) > "00", Ext & "e ", Left(Ext, Len(Ext) - 1))
+                            Ext = IIf(Right(NumText, 2) > "00", Ext & "e ", Left(Ext, Len(Ext) - 1))
                             '-- Transformam a centena do n£mero em Extenso
 
                         End If
                         NumText = Right(NumText, 2)
 
                     Case 2
-                        Ext = Ext & Dezena((NumText))
+                        Ext = Ext & Dezena(NumText)
 
                         NumText = ""
 
                     Case 1
-                        Ext = Unidade((NumText))
+                        Ext = Unidade(NumText)
 
 
                 End Select
@@ -195,7 +195,6 @@ Partial Public Class classPrincipal
     End Function
     Public Shared Function GetClasseTarifaria(pIdClasseTarifaria As Integer) As String
 
-        Dim strClasseTarifaria As String = ""
         Dim strSQL As String = ""
         Dim rstClasseTarifaria As New ADODB.Recordset
 
@@ -399,10 +398,7 @@ RKXErr:
 
             End If
 
-            Dim strOracleHome As String = ""
-
-            strOracleHome = istrOracleHome
-            Return strOracleHome
+            Return istrOracleHome
 
         End If
 
@@ -486,7 +482,6 @@ RKXErr:
 
     Public Shared Function GetIdSistema(pPrefixoTabelas As String) As Integer
 
-        Dim strSistema As String = ""
         Dim strSQL As String = ""
         Dim rstSistema As New ADODB.Recordset
 
@@ -511,11 +506,10 @@ RKXErr:
     Public Shared Function GetImageFromBLOB(pBytBLOBData() As Byte) As System.Drawing.Image
 
         Dim sstrm As IO.MemoryStream
-        Dim bytFotoBLOB() As Byte = pBytBLOBData
 
         ' GDI+ needs the source stream to stay open for the whole life of the Image, so this
         ' stream is left undisposed.
-        sstrm = New IO.MemoryStream(bytFotoBLOB)
+        sstrm = New IO.MemoryStream(pBytBLOBData)
         Return System.Drawing.Image.FromStream(sstrm)
 
     End Function
@@ -527,7 +521,6 @@ RKXErr:
                 ' As in GetImageFromBLOB, the stream stays open for the whole life of the Image.
                 Dim MemoryStreamFoto As New IO.MemoryStream(Foto)
                 ToolStripButton_Owner.Image = Image.FromStream(MemoryStreamFoto)
-                Foto = Nothing
             Else
                 ToolStripButton_Owner.Image = Nothing
             End If
@@ -543,7 +536,6 @@ RKXErr:
                 ' As in GetImageFromBLOB, the stream stays open for the whole life of the Image.
                 Dim MemoryStreamFoto As New IO.MemoryStream(Foto)
                 PictureBox_Owner.Image = Image.FromStream(MemoryStreamFoto)
-                Foto = Nothing
             Else
                 PictureBox_Owner.Image = Nothing
             End If
@@ -674,7 +666,6 @@ RKXErr:
 
         Else
             Dim strSQL As String = ""
-            Dim strDescricao As String = ""
             Dim rstAux As New ADODB.Recordset
 
             strSQL = "SELECT `descricao` "

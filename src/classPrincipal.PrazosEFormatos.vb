@@ -131,8 +131,6 @@ Partial Public Class classPrincipal
         Dim rs As New ADODB.Recordset
         Dim valorTaxa As Double = 0
 
-        getValorTaxaPorFase = 0
-
         ' Group B picks the column by phase, and any other group uses valor_grupo_a. An unknown
         ' phase or a failed query gives 0.
         If classMySQL.Consultar(strSQL, rs, True, True) Then
@@ -399,7 +397,7 @@ Partial Public Class classPrincipal
         Dim feriados As Date() = RetornaFeriadosApartirDaData(pDataSolicitacao)
         Select Case pTipoCalculo
             Case "HS"
-                Dim i As New Integer
+                Dim i As Integer
                 ' Adds one hour at a time and counts only hours that land on a weekday that is not
                 ' a holiday. Example: Friday 17:00 plus 10 hours gives Monday 03:00.
                 While i < pPrazo
@@ -417,7 +415,7 @@ Partial Public Class classPrincipal
                 ElseIf result.DayOfWeek = DayOfWeek.Sunday Then
                     result = result.AddDays(1)
                 End If
-                Dim i As New Integer
+                Dim i As Integer
                 While i < pPrazo
                     result = result.AddDays(1)
                     If diasUteis.Contains(result.DayOfWeek) AndAlso (Not feriados.Contains(result.Date)) Then
@@ -471,7 +469,6 @@ Partial Public Class classPrincipal
     ''' port is fixed at 587.
     ''' </summary>
     Public Shared Function EnviarEmail(ByVal email_destino() As String, ByVal diretorio_anexo As String, ByVal corpo_email As String, ByVal assunto As String, ByVal email_cc() As String) As String
-        Dim rs As New ADODB.Recordset
         Dim str_ServidorSmtp As String = GetConfig("email.ServidorSMTP", Nothing, "", "")
         Dim str_MsgErro As String = ""
 
@@ -543,7 +540,6 @@ Partial Public Class classPrincipal
     End Function
 
     Public Shared Function BackupExiste(ByVal pDatabase As String, ByVal pData As Date) As Boolean
-        Dim strCampos As String = ""
         Dim strSQL As String = ""
         Dim rs As New ADODB.Recordset
 
@@ -570,10 +566,7 @@ Partial Public Class classPrincipal
     ''' FileInfo.Length throws FileNotFoundException when the file does not exist.
     ''' </summary>
     Public Shared Function GetFileSize(ByVal pCaminhoArquivo As String) As Long
-        Dim Fin As New FileInfo(pCaminhoArquivo)
-        Dim fSize As Long = Fin.Length
-
-        Return fSize
+        Return New FileInfo(pCaminhoArquivo).Length
     End Function
 
     ''' <summary>

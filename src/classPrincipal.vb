@@ -418,11 +418,9 @@ Partial Public Class classPrincipal
 
 
         Dim conexaoSuporte As ADODB.Connection
-        Dim reg_control As ADODB.Command
 
 
         conexaoSuporte = New ADODB.Connection
-        reg_control = New ADODB.Command
         sql = "`cod_usuario` = " & usuario.id & ", "
         sql = sql & "`login_usuario` = '" & EscaparSql(usuario.login) & "', "
         sql = sql & "`descricao` = '" & SetStringMySql(pDescricao, False).Trim & "', "
