@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-''' <summary>Jobs 1 to 4, 6, 7 and 10: connections, queries, statements, transactions.</summary>
+''' <summary>Connections, queries, statements, transactions.</summary>
 Public Class ConexaoTests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>Jobs 11 to 14: settings.</summary>
+''' <summary>Settings.</summary>
 Public Class ConfiguracaoTests
 
     <Fact>

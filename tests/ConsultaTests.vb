@@ -1,4 +1,4 @@
-''' <summary>Jobs 28 to 32: field values, single values, report data, schema questions, references.</summary>
+''' <summary>Field values, single values, report data, schema questions, references.</summary>
 Public Class ConsultaTests
 
     Public Sub New()

@@ -1,4 +1,4 @@
-''' <summary>Jobs 41 to 43: backups and file sizes, the menu tree, accounting.</summary>
+''' <summary>Backups and file sizes, the menu tree, accounting.</summary>
 Public Class ContabTests
 
     Public Sub New()

@@ -1,4 +1,4 @@
-''' <summary>Jobs 21 and 37: dates, periods, deadlines and holidays. 21/04/2031 is a Monday holiday.</summary>
+''' <summary>Dates, periods, deadlines and holidays. 21/04/2031 is a Monday holiday.</summary>
 Public Class DatasTests
     Private Shared ReadOnly Feriado As New Date(2031, 4, 21)
 

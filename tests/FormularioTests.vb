@@ -1,4 +1,4 @@
-''' <summary>Jobs 22, 23 and 27: key filters, required fields, lists and the strip controls.</summary>
+''' <summary>Key filters, required fields, lists and the strip controls.</summary>
 Public Class FormularioTests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>Jobs 5, 24, 25 and 26: grids, combo boxes and pictures filled from the database.</summary>
+''' <summary>Grids, combo boxes and pictures filled from the database.</summary>
 Public Class GradeTests
 
     Public Sub New()

@@ -1,4 +1,4 @@
-''' <summary>Jobs 33 to 36: service records, service orders, meters and customers.</summary>
+''' <summary>Service records, service orders, meters and customers.</summary>
 Public Class OsTests
 
     Public Sub New()

@@ -1,6 +1,6 @@
 Imports System.Text
 
-''' <summary>Jobs 15 to 17: change tracking, error logs and audit copies.</summary>
+''' <summary>Change tracking, error logs and audit copies.</summary>
 Public Class RastreamentoTests
 
     Public Sub New()

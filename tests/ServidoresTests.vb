@@ -2,7 +2,7 @@ Imports System.Net.Sockets
 Imports Microsoft.Win32
 
 ''' <summary>
-''' Jobs 8, 9 and 38 to 40: servers and an installed client that these machines don't have, reached
+''' Servers and an installed client that these machines don't have, reached
 ''' on this machine only (SMTP, HTTP and FTP servers from Debian's Python packages; the local MariaDB
 ''' through an ODBC driver named by the caller; keys written into Mono's registry).
 ''' </summary>

@@ -1,4 +1,4 @@
-''' <summary>Jobs 18 to 20: text, documents and formats, state registration.</summary>
+''' <summary>Text, documents and formats, state registration.</summary>
 Public Class TextoTests
 
     <Fact>
