@@ -92,14 +92,23 @@ Public Class ConexaoTests
         Assert.True(classMySQL.Consultar("SELECT CONNECTION_ID() AS id", rs))
         Assert.NotEqual(sessao, rs.Fields("id").Value)
         Assert.Equal(0, classMySQL.pint_Contador_Tentativa_Conexao)
-        ' A statement over the server's packet limit drops every new connection: it is resent
-        ' three times, then the loss is reported.
-        Dim grande As String = "SELECT '" & New String("a"c, 17 * 1024 * 1024) & "'"
-        Dim ok As Boolean = True
-        Dim textos = Mensagens(Sub() Assert.True(Threading.Tasks.Task.Run(Sub() ok = classMySQL.Consultar(grande, New ADODB.Recordset, False, False)).Wait(60000)))
+        ' A statement whose session is killed from the tests' own session while it runs comes back
+        ' as a lost connection (2013) on every try, each resend included: it is resent three
+        ' times, then the loss is reported.
+        Const lento As String = "SELECT SLEEP(10) AS perde_a_conexao"
+        Dim consulta As Threading.Tasks.Task(Of Boolean) = Nothing
+        Dim textos = Mensagens(Sub()
+                                   consulta = Threading.Tasks.Task.Run(Function() classMySQL.Consultar(lento, New ADODB.Recordset, False, False))
+                                   Dim relogio = Stopwatch.StartNew()
+                                   While Not consulta.Wait(50) AndAlso relogio.ElapsedMilliseconds < 60000
+                                       Dim id = Valor("SELECT ID FROM information_schema.PROCESSLIST WHERE INFO = ? AND COMMAND <> 'Killed'", lento)
+                                       If id IsNot Nothing Then Sql("KILL CONNECTION " & id)
+                                   End While
+                               End Sub)
+        Assert.True(consulta.IsCompleted)
         ' That path's Application.Exit leaves a quit message, which would close the next message box at once.
         Application.DoEvents()
-        Assert.False(ok)
+        Assert.False(consulta.Result)
         Assert.Equal(3, classMySQL.pint_Contador_Tentativa_Conexao)
         Assert.StartsWith("A conexão com o banco de dados MySQL foi perdida!", Assert.Single(textos))
         classMySQL.Desconectar()
